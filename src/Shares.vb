@@ -295,15 +295,15 @@ Public Class Shares
     End Function
 
     ''' <summary>
-    ''' Masks to iBitWidth bits, inverts them and adds one: 3 at width 8 gives &amp;HFD. The final
-    ''' add is not masked, so 0 gives 2^iBitWidth.
+    ''' Masks to iBitWidth bits, inverts them and adds one: 3 at width 8 gives &amp;HFD. The result
+    ''' is masked to iBitWidth bits too, so 0 gives 0.
     ''' </summary>
     Public Shared Function TwosComplement(ByVal iVal As Integer, ByVal iBitWidth As Integer) As Integer
         Dim iMax As Integer = (2 ^ iBitWidth) - 1
         Dim iRv As Integer
         iRv = iVal And iMax
         iRv = iRv Xor iMax
-        iRv += 1
+        iRv = (iRv + 1) And iMax
         Return iRv
     End Function
 
@@ -353,8 +353,8 @@ Public Class Shares
         Dim dDate As DateTime = Now
 
         sRv = dDate.Hour.ToString.PadLeft(2, "0")
-        sRv &= dDate.Hour.ToString.PadLeft(2, "0")
         sRv &= dDate.Minute.ToString.PadLeft(2, "0")
+        sRv &= dDate.Second.ToString.PadLeft(2, "0")
 
         Return sRv
     End Function

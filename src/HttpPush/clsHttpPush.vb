@@ -102,6 +102,10 @@ Namespace HttpPush
                             bHasStatus = True
                             _Status.Add(sValue)
 
+                        Case "ccid"
+                            bHasCCID = True
+                            _CCID.Add(sValue)
+
                         Case Else
                             bHasUnknown = True
                             _Unknowns.Add(sKey, sValue)

@@ -327,7 +327,7 @@ Namespace Modbus
                         If Len(sInput) > 11 Then
                             ' The echo holds two 16-bit fields, at characters 5 to 8 and 9 to 12.
                             rC.Register = CInt("&H" & Mid(sInput, 5, 4))
-                            rC.RegisterCount = CInt("&H" & Mid(sInput, 9, 4))
+                            rC.WriteValue = CInt("&H" & Mid(sInput, 9, 4))
                         End If
                     Case ModbusCommands.x10_WriteMultipleRegisters
                         If Len(sInput) > 11 Then

@@ -21,7 +21,7 @@ Namespace Global.ctlGauge
         Private fValue As Single
         Private iRange As Integer
         Private aRangeStart(4), aRangeEnd(4) As Single
-        Private aRangeInner() As Integer = {70, 1, 70, 70, 70}
+        Private aRangeInner() As Integer = {70, 70, 70, 70, 70}
         Private aRangeOuter() As Integer = {75, 75, 75, 75, 75}
 
         ''' <summary>Where the needle points: Value at once, or stepped toward it while Animated.</summary>

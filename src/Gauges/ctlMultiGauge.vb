@@ -33,11 +33,10 @@ Namespace Global.libGauges
 
         Public Sub New()
             Size = New Size(209, 165)
-            OnOff.FlatAppearance.CheckedBackColor = Color.LimeGreen
             OnOff.Location = New Point((Width - OnOff.Width) \ 2, (Height - OnOff.Height) \ 2)
             ' Value and ThermTopValue go with the bar; Units and UnitsLow go with the dial.
-            Dim aBounds() As Rectangle = {New Rectangle(3, 147, 70, 15), New Rectangle(0, 127, 209, 15),
-                New Rectangle(0, 147, 209, 15), New Rectangle(3, 3, 120, 15), New Rectangle(136, 3, 70, 15)}
+            Dim aBounds() As Rectangle = {New Rectangle(3, 147, 70, 15), New Rectangle(55, 127, 100, 15),
+                New Rectangle(45, 147, 120, 15), New Rectangle(3, 3, 120, 15), New Rectangle(136, 3, 70, 15)}
             For i As Integer = 0 To 4
                 aLabels(i) = New Label With {.Bounds = aBounds(i), .BackColor = Color.Transparent}
                 If i = GaugeLabels.Units OrElse i = GaugeLabels.UnitsLow Then aLabels(i).TextAlign = ContentAlignment.MiddleCenter
@@ -47,7 +46,13 @@ Namespace Global.libGauges
             Therm.Visible = False
             Controls.Add(OnOff)
             Controls.Add(Therm)
+            Dial.Dock = DockStyle.Fill
+            AddHandler OnOff.CheckedChanged, AddressOf OnOff_CheckedChanged
             Controls.Add(Dial)
+        End Sub
+
+        Private Sub OnOff_CheckedChanged(sender As Object, e As EventArgs)
+            OnOff.BackColor = If(OnOff.Checked, Color.LimeGreen, Color.DimGray)
         End Sub
 
         Public ReadOnly Property Labels(eLabel As GaugeLabels) As Label

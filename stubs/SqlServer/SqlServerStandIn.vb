@@ -148,6 +148,9 @@ Module SqlServerStandIn
                 Dim sName As String = Encoding.Unicode.GetString(b, p + 1, b(p) * 2)
                 p += b(p) * 2 + 2
                 Dim oValue As Object = ReadValue(b, p)
+                ' InsertRow sends every value as text, for the server to convert: a Boolean's
+                ' "True" / "False" becomes a bit's 1 / 0.
+                If TypeOf oValue Is String AndAlso Regex.IsMatch(oValue, "^(true|false)$", RegexOptions.IgnoreCase) Then oValue = CBool(oValue)
                 If i = 0 Then sStmt = oValue Else If i > 1 Then colParams.Add(New SqliteParameter(sName, oValue))
                 i += 1
             End While

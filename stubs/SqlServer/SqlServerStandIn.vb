@@ -24,9 +24,13 @@ Module SqlServerStandIn
         If args.Length > 2 Then
             For Each sBatch As String In Regex.Split(File.ReadAllText(args(2)), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
                 For Each sStmt As String In SplitStatements(sBatch)
-                    Using Cmd As SqliteCommand = Prepare(sStmt, Nothing)
-                        Cmd.ExecuteNonQuery()
-                    End Using
+                    Try
+                        Using Cmd As SqliteCommand = Prepare(sStmt, Nothing)
+                            Cmd.ExecuteNonQuery()
+                        End Using
+                    Catch ex As SqliteException
+                        Console.WriteLine(ex.Message)
+                    End Try
                 Next
             Next
         End If

@@ -16,6 +16,9 @@ Public Class GaugeSettingsDialogTests
         For Each s In {sGauges, sIO, clsDeviceMonitorPreset.GetGaugeSettingsFilePath(sPRESET), clsDeviceMonitorPreset.GetIOSettingsFilePath(sPRESET)}
             If Directory.Exists(s) Then Directory.Delete(s) Else If File.Exists(s) Then File.Delete(s)
         Next
+        For Each s In {clsDeviceMonitorPreset.PresetsDirectory, clsDeviceMonitorPreset.BannerUserDirectory}
+            If Directory.Exists(s) AndAlso Not Directory.EnumerateFileSystemEntries(s).Any Then Directory.Delete(s)
+        Next
     End Sub
 
     ''' <summary>

@@ -58,6 +58,8 @@ Partial Class frmDX80GaugeSettings
         '
         'tblGauges
         '
+        Me.tblGauges.AutoSize = True
+        Me.tblGauges.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
         Me.tblGauges.ColumnCount = 5
         Me.tblGauges.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 70.0!))
         Me.tblGauges.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 150.0!))

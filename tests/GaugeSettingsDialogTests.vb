@@ -13,7 +13,8 @@ Public Class GaugeSettingsDialogTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each s In {sGauges, sIO, clsDeviceMonitorPreset.GetGaugeSettingsFilePath(sPRESET), clsDeviceMonitorPreset.GetIOSettingsFilePath(sPRESET)}
+        For Each s In {sGauges, sIO, clsDeviceMonitorPreset.GetGaugeSettingsFilePath(sPRESET), clsDeviceMonitorPreset.GetIOSettingsFilePath(sPRESET),
+                            clsDeviceMonitorPreset.GetIOSettingsFilePath(""), clsDeviceMonitorPreset.GetGaugeSettingsFilePath("")}
             If Directory.Exists(s) Then Directory.Delete(s) Else If File.Exists(s) Then File.Delete(s)
         Next
         For Each s In {clsDeviceMonitorPreset.PresetsDirectory, clsDeviceMonitorPreset.BannerUserDirectory}

@@ -400,7 +400,7 @@ Public Class frmAtmelWizard
                             ' byte ReadFuses(0), joined as hex text. For example &HD9 and &HE2
                             ' give "&HD9E2", which is 55778.
                             CAtmel.FuseBytes = _
-                                  CInt("&H" & Hex(CAtmelCmd.ReadFuses(1)) & Hex(CAtmelCmd.ReadFuses(0)))
+                                  CInt("&H" & Hex(CAtmelCmd.ReadFuses(1)) & Hex(CAtmelCmd.ReadFuses(0)).PadLeft(2, "0"c))
                             CAtmel.ExtendedFuseByte = CAtmelCmd.ReadFuses(2)
                             bReturn = InitVerifyFuses() ' verify fuses
                         Catch ex As Exception

@@ -132,7 +132,7 @@ Public Class AtmelWizardTests
         Assert.Contains("Could not enter programming mode.", ReadSignature())
         ' No programmer tool on PATH at all.
         Chip("1E 95 03", "E2 D9 FF")
-        Environment.SetEnvironmentVariable("PATH", msPath)
+        Environment.SetEnvironmentVariable("PATH", Path.GetTempPath)
         Assert.Contains("Programming hardware not found.", ReadSignature())
     End Sub
 

@@ -24,7 +24,7 @@ Module modAvrIspMkII
         Dim sMemory As String = "", sFile As String = ""
         If sArgs.Length = 3 Then sMemory = sArgs(1) : sFile = sArgs(2)
         Dim sChipMemory As String = Path.Combine(msChip, IIf(sMemory = "Flash", "flash.hex", "eeprom.eep"))
-        Dim sFuses() As String = File.ReadAllText(Path.Combine(msChip, "fuses")).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim sFuses() As String = File.ReadAllText(Path.Combine(msChip, "fuses")).Trim.Split(" "c)
         Select Case sArgs(0)
             Case "ReadSignature"
                 Console.WriteLine("Signature read: " & File.ReadAllText(Path.Combine(msChip, "signature")).Trim)

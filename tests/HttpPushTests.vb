@@ -2,8 +2,31 @@ Imports System.Web
 Imports libMELNENO.MELNENO.HttpPush
 
 Public Class HttpPushTests
+    Implements IClassFixture(Of SqlServerStandIn)
 
     Private Const sPUSH As String = "id=7&flags=1&reg12=345&reg13=9&event1=on&rule2=hi&erule4=lo&point3=5&status=ok&ccid=8901&zz=1"
+    Private Const sMULTIHOP As String = "dev1=devaddr=ab12,name=Pump,slid=3,grn=95_yl=3_re=1_mi=1_ts=10:00,pushreg=5_val=12_units=C_type=T,pushreg=6_val=7&clr1=id=5,id=x"
+
+    Private ReadOnly sConn As String
+
+    Public Sub New(ByVal oServer As SqlServerStandIn)
+        sConn = oServer.ConnString
+    End Sub
+
+    ''' <summary>
+    ''' Loads src/Database/schema.sql with its tables named for sPrefix, so each test has its own.
+    ''' </summary>
+    Private Sub LoadSchema(ByVal sPrefix As String)
+        Dim sFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "src", "Database", "schema.sql")
+        Database.SQL.ExecuteNonQuery(sConn, File.ReadAllText(sFile).Replace("CREATE TABLE ", "CREATE TABLE " & sPrefix))
+    End Sub
+
+    ''' <summary>
+    ''' Each row of the query as its values joined by "|".
+    ''' </summary>
+    Private Function Rows(ByVal sQuery As String) As String()
+        Return Database.SQL.GetTable(sConn, True, sQuery).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray
+    End Function
 
     <Fact>
     Public Sub Job13_ParseSortsAPushByKey()
@@ -41,6 +64,35 @@ Public Class HttpPushTests
     End Sub
 
     <Fact>
+    Public Sub Job14_LogToDBStoresThePushItsParametersAndResponse()
+        LoadSchema("J14_")
+        Dim req As New HttpRequest("", "http://127.0.0.1/push.aspx", sPUSH)
+        Dim oLog As New clsHttpLogging(clsHttpPush.Parse(req.QueryString), sConn, "")
+        oLog.LogToDB(req, "J14_")
+        Assert.Equal({"1|http://127.0.0.1/push.aspx|" & sPUSH & "|0|False"}, Rows("SELECT ID, Url, Query, PushType, Processed FROM J14_Push"))
+        Assert.Equal({"1|id=7"}, Rows("SELECT PushID, Response FROM J14_PushTX"))
+        Assert.Equal({"1|1|on"}, Rows("SELECT PushID, EventIdx, EventVal FROM J14_PushEvent"))
+        Assert.Equal({"1|12|345", "1|13|9"}, Rows("SELECT PushID, RegIdx, RegVal FROM J14_PushRegValue ORDER BY RegIdx"))
+        Assert.Equal({"1|0|7", "1|1|1", "1|2|hi", "1|3|lo", "1|4|5", "1|5|ok", "1|6|8901"}, Rows("SELECT PushID, ParamType, ParamVal FROM J14_PushOther ORDER BY ParamType"))
+        Assert.Equal({"1|12|345|False", "2|13|9|False"}, Rows("SELECT ID, RegID, RegVal, Processed FROM J14_RegisterStatus ORDER BY ID"))
+    End Sub
+
+    <Fact>
+    Public Sub LogToDB_SecondPushUpdatesRegisterStatusInPlace()
+        LoadSchema("P2_")
+        For Each sQuery In {"reg12=345&reg13=9", "reg12=346&reg14=1"}
+            Dim req As New HttpRequest("", "http://127.0.0.1/push.aspx", sQuery)
+            clsHttpPush.Parse(req.QueryString).LogToDB(sConn, req, "P2_")
+        Next
+        Assert.Equal({"1|12|345", "1|13|9", "2|12|346", "2|14|1"}, Rows("SELECT PushID, RegIdx, RegVal FROM P2_PushRegValue ORDER BY PushID, RegIdx"))
+        Assert.Equal({"1|12|346", "2|13|9", "3|14|1"}, Rows("SELECT ID, RegID, RegVal FROM P2_RegisterStatus ORDER BY ID"))
+        Assert.Equal({"1|", "2|"}, Rows("SELECT PushID, Response FROM P2_PushTX ORDER BY PushID"))
+        Assert.Empty(Rows("SELECT * FROM P2_PushOther"))
+        Dim dTime = CDate(Database.SQL.GetTable(sConn, True, "SELECT RegTime FROM P2_RegisterStatus WHERE RegID=12").Rows(0)(0))
+        Assert.InRange(dTime, Now.AddMinutes(-5), Now)
+    End Sub
+
+    <Fact>
     Public Sub Job15_LogToFileWritesTheRequestAndEntries()
         Dim sFile = Path.GetTempFileName
         Try
@@ -65,10 +117,8 @@ Public Class HttpPushTests
         oNone.LogToFile(New Specialized.NameValueCollection, Nothing)
     End Sub
 
-    Private Const sMULTIHOP As String = "dev1=devaddr=ab12,name=Pump,slid=3,grn=95_yl=3_re=1_mi=1_ts=10:00,pushreg=5_val=12_units=C_type=T,pushreg=6_val=7&clr1=id=5,id=x"
-
     <Fact>
-    Public Sub Job16_MultihopPushParsesDevicesAndCommands()
+    Public Sub Job16_MultihopPushParsesAndLogsItsDevices()
         Dim m As New clsMultihopPush(sMULTIHOP)
         Dim d = m.Devices.Single
         Assert.Equal("ab12", d.DeviceAddress)
@@ -81,6 +131,14 @@ Public Class HttpPushTests
         Assert.Equal("C", d.PushRegisters(0).Units)
         Assert.Equal({"5", "x"}, m.Commands.Single.ClearCommands.Select(Function(c) c.ID).ToArray)
         Assert.Equal(1, clsMultihopPush.Parse(HttpUtility.ParseQueryString(sMULTIHOP)).Devices.Count)
+        LoadSchema("J16_")
+        m.LogItPlease(sConn, "J16_", 1)
+        ' Each field a push reports gets its key; the address matches in upper case; a device
+        ' without one is skipped.
+        Call New clsMultihopPush("dev1=devaddr=AB12,health=ok,grn=90_yl=10,pushreg=6_val=8&dev2=name=NoAddress").LogItPlease(sConn, "J16_", 2)
+        Assert.Equal({"1|AB12|1||1|2"}, Rows("SELECT ID, Address, Name, Model, Slid, Health FROM J16_MhDevices"))
+        Assert.Equal({"1|2|2|2|2|1"}, Rows("SELECT DeviceID, Green, Yellow, Red, Miss, Time FROM J16_MhSiteSurv"))
+        Assert.Equal({"1|5|1|1|1|", "1|6|||2|"}, Rows("SELECT DeviceID, RegID, RegType, RegUnits, RegVal, RegTime FROM J16_MhRegisters ORDER BY RegID"))
     End Sub
 
     <Fact>
@@ -91,10 +149,18 @@ Public Class HttpPushTests
     End Sub
 
     <Fact>
-    Public Sub Job17_PushCommandParse()
-        Dim c = clsMultihopPushCommand.Parse("id=5,id=6,cmd=go")
-        Assert.Equal("id=5,id=6,cmd=go", c.Command)
-        Assert.Equal({"5", "6"}, c.ClearCommands.Select(Function(x) x.ID).ToArray)
+    Public Sub Job17_ClearItMarksPushCommandsProcessed()
+        LoadSchema("J17_")
+        For Each sCmd In {"a", "b", "c"}
+            Database.SQL.InsertRow(sConn, New Object() {"J17_PushCmd", "Command", sCmd, "Processed", 0})
+        Next
+        Dim c = clsMultihopPushCommand.Parse("id=1,id=3,id=2x")
+        Assert.Equal("id=1,id=3,id=2x", c.Command)
+        ' An id that is not a whole number is ignored.
+        For Each oClear In c.ClearCommands
+            oClear.ClearIt(sConn, "J17_")
+        Next
+        Assert.Equal({"1|True", "2|False", "3|True"}, Rows("SELECT ID, Processed FROM J17_PushCmd ORDER BY ID"))
     End Sub
 
 End Class

@@ -40,8 +40,8 @@ Namespace Database
             Dim Cmd As New SqlClient.SqlCommand(String.Format("INSERT INTO {0} (Url,Query,PushType,Processed,Received) VALUES (@Url,@Query,@PushType,@Processed,@Received); SELECT SCOPE_IDENTITY()", TableName(Tables.Push, True, sPrefix)))
             Cmd.Parameters.AddWithValue("@Url", sUrl)
             Cmd.Parameters.AddWithValue("@Query", sQuery)
-            Cmd.Parameters.AddWithValue("@PushType", CInt(InType).ToString)
-            Cmd.Parameters.AddWithValue("@Processed", If(bProcessed, "1", "0"))
+            Cmd.Parameters.AddWithValue("@PushType", CInt(InType))
+            Cmd.Parameters.AddWithValue("@Processed", bProcessed)
             Cmd.Parameters.AddWithValue("@Received", TimeText(Now))
             Using Conn As New SqlClient.SqlConnection(sConnString)
                 Conn.Open()
@@ -57,10 +57,16 @@ Namespace Database
             SQL.InsertRow(sConnString, New Object() {TableName(Tables.PushTX, True, sPrefix), "PushID", lPushID, "Response", sResponse})
         End Sub
 
+        ''' <summary>
+        ''' One event of push lPushID: "event1=on" gives index "1" and value "on".
+        ''' </summary>
         Public Sub StoreEvent(ByVal sConnString As String, ByVal lPushID As Long, ByVal sIndex As String, ByVal sValue As String, ByVal sPrefix As String)
             SQL.InsertRow(sConnString, New Object() {TableName(Tables.PushEvent, True, sPrefix), "PushID", lPushID, "EventIdx", sIndex, "EventVal", sValue})
         End Sub
 
+        ''' <summary>
+        ''' One register value of push lPushID: "reg12=345" gives index "12" and value "345".
+        ''' </summary>
         Public Sub StoreRegValue(ByVal sConnString As String, ByVal lPushID As Long, ByVal sIndex As String, ByVal sValue As String, ByVal sPrefix As String)
             SQL.InsertRow(sConnString, New Object() {TableName(Tables.PushRegValue, True, sPrefix), "PushID", lPushID, "RegIdx", sIndex, "RegVal", sValue})
         End Sub

@@ -80,16 +80,34 @@ Public Class HttpPushTests
     <Fact>
     Public Sub LogToDB_SecondPushUpdatesRegisterStatusInPlace()
         LoadSchema("P2_")
-        For Each sQuery In {"reg12=345&reg13=9", "reg12=346&reg14=1"}
+        For Each sQuery In {"reg12=345&reg13=9", "reg12=346&reg14=1&event3=true"}
             Dim req As New HttpRequest("", "http://127.0.0.1/push.aspx", sQuery)
             clsHttpPush.Parse(req.QueryString).LogToDB(sConn, req, "P2_")
         Next
         Assert.Equal({"1|12|345", "1|13|9", "2|12|346", "2|14|1"}, Rows("SELECT PushID, RegIdx, RegVal FROM P2_PushRegValue ORDER BY PushID, RegIdx"))
         Assert.Equal({"1|12|346", "2|13|9", "3|14|1"}, Rows("SELECT ID, RegID, RegVal FROM P2_RegisterStatus ORDER BY ID"))
         Assert.Equal({"1|", "2|"}, Rows("SELECT PushID, Response FROM P2_PushTX ORDER BY PushID"))
+        ' A text column keeps "true" as sent; only a BIT column takes it as 1.
+        Assert.Equal({"2|3|true"}, Rows("SELECT PushID, EventIdx, EventVal FROM P2_PushEvent"))
         Assert.Empty(Rows("SELECT * FROM P2_PushOther"))
         Dim dTime = CDate(Database.SQL.GetTable(sConn, True, "SELECT RegTime FROM P2_RegisterStatus WHERE RegID=12").Rows(0)(0))
         Assert.InRange(dTime, Now.AddMinutes(-5), Now)
+    End Sub
+
+    <Fact>
+    Public Sub LogToDB_PushesFromSeveralThreadsEachTieTheirRowsToTheirOwnPush()
+        LoadSchema("MT_")
+        Dim aThreads = Enumerable.Range(0, 8).Select(Function(t) New Threading.Thread(
+            Sub()
+                For i As Integer = 1 To 5
+                    Dim req As New HttpRequest("", "http://127.0.0.1/push.aspx", "id=" & (t * 10 + i))
+                    Call New clsHttpLogging(clsHttpPush.Parse(req.QueryString), sConn, "").LogToDB(req, "MT_")
+                Next
+            End Sub)).ToList
+        aThreads.ForEach(Sub(t) t.Start())
+        aThreads.ForEach(Sub(t) t.Join())
+        ' Each push's response row carries that push's own ID.
+        Assert.Equal(40, Rows("SELECT p.ID FROM MT_Push p JOIN MT_PushTX t ON t.PushID = p.ID WHERE p.Query = t.Response").Length)
     End Sub
 
     <Fact>

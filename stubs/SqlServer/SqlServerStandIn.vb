@@ -152,9 +152,6 @@ Module SqlServerStandIn
                 Dim sName As String = Encoding.Unicode.GetString(b, p + 1, b(p) * 2)
                 p += b(p) * 2 + 2
                 Dim oValue As Object = ReadValue(b, p)
-                ' InsertRow sends every value as text, for the server to convert: a Boolean's
-                ' "True" / "False" becomes a bit's 1 / 0.
-                If TypeOf oValue Is String AndAlso Regex.IsMatch(oValue, "^(true|false)$", RegexOptions.IgnoreCase) Then oValue = CBool(oValue)
                 If i = 0 Then sStmt = oValue Else If i > 1 Then colParams.Add(New SqliteParameter(sName, oValue))
                 i += 1
             End While
@@ -233,9 +230,10 @@ Module SqlServerStandIn
     Private Function Run(ByVal w As BinaryWriter, ByVal sBatch As String, ByVal colParams As List(Of SqliteParameter)) As Boolean
         Dim iTok As Byte = If(colParams Is Nothing, &HFD, &HFF)
         Dim bOk As Boolean = True
-        For Each sStmt As String In SplitStatements(sBatch)
-            Try
-                SyncLock oDb
+        ' The whole batch runs before another session's, so last_insert_rowid() is its own.
+        SyncLock oDb
+            For Each sStmt As String In SplitStatements(sBatch)
+                Try
                     Using Cmd As SqliteCommand = Prepare(sStmt, colParams), r As SqliteDataReader = Cmd.ExecuteReader()
                         If r.FieldCount > 0 Then
                             Done(w, iTok, &H11, WriteRows(w, r))
@@ -245,13 +243,13 @@ Module SqlServerStandIn
                             Done(w, iTok, 1, 0)
                         End If
                     End Using
-                End SyncLock
-            Catch ex As Exception
-                ErrorTok(w, ex.Message)
-                bOk = False
-                Exit For
-            End Try
-        Next
+                Catch ex As Exception
+                    ErrorTok(w, ex.Message)
+                    bOk = False
+                    Exit For
+                End Try
+            Next
+        End SyncLock
         If colParams Is Nothing Then Done(w, &HFD, If(bOk, 0, 2), 0)
         Return bOk
     End Function
@@ -301,8 +299,22 @@ Module SqlServerStandIn
         If mTop.Success Then sSql = "SELECT " & sSql.Substring(mTop.Length) & " LIMIT " & mTop.Groups(1).Value
         Dim Cmd As New SqliteCommand(sSql, oDb)
         If colParams IsNot Nothing Then
+            ' InsertRow and UpdateRow send every value as text, named after its column. As on SQL
+            ' Server, "True" / "False" becomes 1 / 0 where it goes into a BIT column of the table.
+            Dim colBits As New List(Of String)
+            Dim mTable As Match = Regex.Match(sSql, "^\s*(?:INSERT\s+INTO|UPDATE)\s+\[?(\w+)", RegexOptions.IgnoreCase)
+            If mTable.Success Then
+                Using CmdInfo As New SqliteCommand("PRAGMA table_info(""" & mTable.Groups(1).Value & """)", oDb), r As SqliteDataReader = CmdInfo.ExecuteReader()
+                    While r.Read()
+                        If CStr(r("type")).ToUpper.Contains("BIT") Then colBits.Add("@" & CStr(r("name")).ToUpper)
+                    End While
+                End Using
+            End If
             For Each prm As SqliteParameter In colParams
-                If sSql.IndexOf(prm.ParameterName, StringComparison.OrdinalIgnoreCase) >= 0 Then Cmd.Parameters.Add(prm.Clone())
+                If sSql.IndexOf(prm.ParameterName, StringComparison.OrdinalIgnoreCase) < 0 Then Continue For
+                Dim oValue As Object = prm.Value
+                If colBits.Contains(prm.ParameterName.ToUpper) AndAlso Regex.IsMatch(oValue.ToString, "^(true|false)$", RegexOptions.IgnoreCase) Then oValue = CBool(oValue)
+                Cmd.Parameters.Add(New SqliteParameter(prm.ParameterName, oValue))
             Next
         End If
         Return Cmd

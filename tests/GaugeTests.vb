@@ -178,6 +178,36 @@ Public Class GaugeTests
         End Using
     End Sub
 
+    ''' <summary>The gauge as the screen shows it, as PNG bytes.</summary>
+    Private Shared Function ScreenOf(g As ctlMultiGauge) As Byte()
+        g.Refresh()
+        Application.DoEvents() : Threading.Thread.Sleep(200) : Application.DoEvents()
+        Using bmp As New Bitmap(g.Width, g.Height), gr = Graphics.FromImage(bmp), m As New MemoryStream
+            gr.CopyFromScreen(g.PointToScreen(Point.Empty), Point.Empty, g.Size)
+            bmp.Save(m, Imaging.ImageFormat.Png)
+            Return m.ToArray
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Job11_EmptyLabelsLeaveTheDialWhole()
+        Using frm As New Form
+            Dim g = clsDeviceMonitorGauge.GetMultiGaugePanel(0)
+            frm.Controls.Add(g)
+            frm.Show()
+            Dim aEmpty = ScreenOf(g)
+            For Each l As ctlMultiGauge.GaugeLabels In [Enum].GetValues(GetType(ctlMultiGauge.GaugeLabels))
+                g.Labels(l).Visible = False
+            Next
+            Dim aHidden = ScreenOf(g)
+            Assert.True(aEmpty.SequenceEqual(aHidden))
+            ' A label with text still shows over the dial.
+            g.Labels(ctlMultiGauge.GaugeLabels.Units).Visible = True
+            g.SetLabel(ctlMultiGauge.GaugeLabels.Units, "14 mA")
+            Assert.False(ScreenOf(g).SequenceEqual(aHidden))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Job11_Rules_NoneHiddenLabelsRangesAndColours()
         Using frm As New Form With {.Size = New Size(1000, 600)}

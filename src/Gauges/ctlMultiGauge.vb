@@ -38,7 +38,7 @@ Namespace Global.libGauges
             Dim aBounds() As Rectangle = {New Rectangle(3, 147, 70, 15), New Rectangle(55, 127, 100, 15),
                 New Rectangle(45, 147, 120, 15), New Rectangle(3, 3, 120, 15), New Rectangle(136, 3, 70, 15)}
             For i As Integer = 0 To 4
-                aLabels(i) = New Label With {.Bounds = aBounds(i), .BackColor = Color.Transparent}
+                aLabels(i) = New DialLabel With {.Bounds = aBounds(i), .BackColor = Color.Transparent}
                 If i = GaugeLabels.Units OrElse i = GaugeLabels.UnitsLow Then aLabels(i).TextAlign = ContentAlignment.MiddleCenter
                 Controls.Add(aLabels(i))
             Next
@@ -48,8 +48,34 @@ Namespace Global.libGauges
             Controls.Add(Therm)
             Dial.Dock = DockStyle.Fill
             AddHandler OnOff.CheckedChanged, AddressOf OnOff_CheckedChanged
+            AddHandler Dial.Gauge.Invalidated, AddressOf Gauge_Invalidated
             Controls.Add(Dial)
         End Sub
+
+        ''' <summary>The labels show the dial under them, so they repaint with it.</summary>
+        Private Sub Gauge_Invalidated(sender As Object, e As InvalidateEventArgs)
+            For Each lbl As Label In aLabels
+                lbl.Invalidate()
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' A label over the dial. Under its text it paints the part of the dial that it covers, so
+        ''' an empty label hides nothing.
+        ''' </summary>
+        Private Class DialLabel
+            Inherits Label
+
+            Protected Overrides Sub OnPaintBackground(e As PaintEventArgs)
+                MyBase.OnPaintBackground(e)
+                Dim ctlDial As ctlGauge.UctGaugeDial = CType(Parent, ctlMultiGauge).Dial
+                If ctlDial.Visible Then
+                    e.Graphics.TranslateTransform(ctlDial.Left - Left, ctlDial.Top - Top)
+                    InvokePaint(ctlDial.Gauge, e)
+                    e.Graphics.ResetTransform()
+                End If
+            End Sub
+        End Class
 
         Private Sub OnOff_CheckedChanged(sender As Object, e As EventArgs)
             OnOff.BackColor = If(OnOff.Checked, Color.LimeGreen, Color.DimGray)

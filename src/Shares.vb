@@ -159,7 +159,7 @@ Public Class Shares
                     tmpbuf(y) = &HF
                 Case Else
                     MsgBox("Please enter a valid command")
-                    tmpbuf(3) = &H1
+                    tmpbuf(y) = &H1
             End Select
         Next
 

@@ -5,6 +5,14 @@ Public Class SharesTests
         Assert.Equal(&HE181, Shares.CRC(New Byte() {1, 2}, 2))
         Assert.Equal("010300000002C40B", Shares.AppendCRC("010300000002"))
         Assert.Equal(New Byte() {&H1A, &HFF}, Shares.str2hex("1aFF"))
+        ' A character that is not hex is prompted about (the prompt is closed here) and read as 1
+        ' in its own place, not in another byte's.
+        Using tmr As New Timer With {.Interval = 100}
+            AddHandler tmr.Tick, Sub() Application.OpenForms.Cast(Of Form).ToList.ForEach(Sub(f) f.Close())
+            tmr.Start()
+            Assert.Equal(New Byte() {0, 0, &H10}, Shares.str2hex("0000G0"))
+            Assert.Empty(Shares.str2hex("G"))
+        End Using
         Assert.Equal("FD", Shares.CheckSum8Bit(":0102"))
         Assert.Equal(&HFD, Shares.TwosComplement(3, 8))
         Assert.Equal(-2, Shares.ToSigned16(&HFFFE))

@@ -441,9 +441,10 @@ Public Class frmAtmelWizard
             Catch
             End Try
         End If
-        ' This clears the whole status label, including the archive progress lines and the opening
-        ' message, so later appends start from empty text.
-        lblProgStatus.Text = ""
+        ' After a good archive this clears the whole status label, including the archive progress
+        ' lines and the opening message, so later appends start from empty text. After a failure
+        ' the label keeps the message that tells which step failed.
+        If bReturn Then lblProgStatus.Text = ""
 
         Return bReturn
     End Function

@@ -411,7 +411,7 @@ Public Class clsDeviceMonitorGauge
                     Adjust(.RangeInnerRadius, dScaleMult, 70)
                     Adjust(.RangeOuterRadius, dScaleMult, 75)
                     .Range_Idx = ctlGauge.AGauge.RangeNames.Range2
-                    Adjust(.RangeInnerRadius, dScaleMult, 1)
+                    Adjust(.RangeInnerRadius, dScaleMult, 70)
                     Adjust(.RangeOuterRadius, dScaleMult, 75)
                     .Range_Idx = ctlGauge.AGauge.RangeNames.Range1
                     Adjust(.ScaleLinesInterInnerRadius, dScaleMult, 70)

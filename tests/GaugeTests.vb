@@ -1,7 +1,7 @@
 Imports libMELNENO.MELNENO.DX80
 Imports libGauges
 
-''' <summary>Jobs 7 to 11: device monitor settings, presets, register values and the gauges.</summary>
+''' <summary>Device monitor settings, presets, register values and the gauges.</summary>
 Public Class GaugeTests
     Implements IDisposable
 
@@ -34,7 +34,7 @@ Public Class GaugeTests
     End Function
 
     <Fact>
-    Public Sub Job7_IOSettingsGiveModbusReads()
+    Public Sub IOSettings_GiveModbusReads()
         Dim L As New clsDeviceMonitorSettingsList From {Node(0, True, 15), Node(2, True, 0, 1, 2, 5), Node(3, False, 4)}
         Dim aCmds = L.GetReadModbusCommands().Cast(Of Modbus.clsModbusCommand)().Select(Function(c) c.Register & "+" & c.RegisterCount)
         Assert.Equal({"15+1", "32+3", "37+1"}, aCmds)
@@ -47,7 +47,7 @@ Public Class GaugeTests
     End Sub
 
     <Fact>
-    Public Sub Job7_Rules_AllRegistersDisabledDevicesAndIndexBounds()
+    Public Sub IOSettings_AllRegistersDisabledDevicesAndIndexBounds()
         Dim x As clsDeviceMonitorSettings = Node(2, True, 3)
         Dim c As Modbus.clsModbusCommand = x.GetReadModbusCommands(True)(0)
         Assert.Equal({32, 16}, {c.Register, c.RegisterCount})
@@ -61,19 +61,19 @@ Public Class GaugeTests
     End Sub
 
     <Fact>
-    Public Sub Job8_LoadSettingsCurrentAndPreset()
+    Public Sub LoadSettings_CurrentAndPreset()
         SaveGauges(clsDeviceMonitorGaugeSettings.SettingsFileGauges(), "Gateway", 1, DeviceOutputTypes.mA_420, clsDeviceMonitorGaugeSettings.GaugeStyles.Dial, "Node 1", 2, DeviceOutputTypes.TempC, clsDeviceMonitorGaugeSettings.GaugeStyles.Bar)
-        SaveGauges(clsDeviceMonitorPreset.GetGaugeSettingsFilePath("zzJob8"), "Node 5", 3, DeviceOutputTypes.Volts, clsDeviceMonitorGaugeSettings.GaugeStyles.Tank)
+        SaveGauges(clsDeviceMonitorPreset.GetGaugeSettingsFilePath("zzLoadPreset"), "Node 5", 3, DeviceOutputTypes.Volts, clsDeviceMonitorGaugeSettings.GaugeStyles.Tank)
         Serialization.Serialize(New clsDeviceMonitorSettingsList From {Node(1, True, 1)}, clsDeviceMonitorSettings.SettingsFileIO())
         Dim G = clsDeviceMonitorGauge.LoadGaugeSettings()
         Assert.Equal(2, G.Count)
         Assert.Equal(DeviceOutputTypes.TempC, G.GetItem(2).Style)
         Assert.Null(G.GetItem(0))
         Assert.Null(G.GetItem(3))
-        Assert.Equal("Node 5", clsDeviceMonitorGauge.LoadGaugeSettings("zzJob8").GetItem(1).Device)
+        Assert.Equal("Node 5", clsDeviceMonitorGauge.LoadGaugeSettings("zzLoadPreset").GetItem(1).Device)
         Dim IO = clsDeviceMonitorGauge.LoadIOSettings()
         Assert.True(IO.ItemByName("Node 1")(1))
-        Assert.Throws(Of FileNotFoundException)(Sub() clsDeviceMonitorGauge.LoadIOSettings("zzJob8"))
+        Assert.Throws(Of FileNotFoundException)(Sub() clsDeviceMonitorGauge.LoadIOSettings("zzLoadPreset"))
         ' GaugeRanges.xml is written when missing, then read as it stands.
         File.Delete("GaugeRanges.xml")
         Dim R = clsDeviceMonitorGauge.LoadGaugeRanges()
@@ -85,7 +85,7 @@ Public Class GaugeTests
     End Sub
 
     <Fact>
-    Public Sub Job9_Presets()
+    Public Sub Presets_ListedFilledAndFound()
         Dim sIO As String = clsDeviceMonitorPreset.GetIOSettingsFilePath("zzLab")
         SaveGauges(clsDeviceMonitorPreset.GetGaugeSettingsFilePath("zzLab"), "Gateway", 1, DeviceOutputTypes.Discrete, clsDeviceMonitorGaugeSettings.GaugeStyles.OnOff)
         SaveGauges(sIO, "x", 0, DeviceOutputTypes.None, clsDeviceMonitorGaugeSettings.GaugeStyles.None)
@@ -107,7 +107,7 @@ Public Class GaugeTests
     End Sub
 
     <Fact>
-    Public Sub Job10_RegisterValuesForDisplay()
+    Public Sub RegisterValues_ForDisplay()
         Assert.Equal(12.0F, clsDeviceMonitorGauge.ConvertRegisterValue(DeviceOutputTypes.mA_420, 32768))
         Assert.Equal(1.0F, clsDeviceMonitorGauge.ConvertRegisterValue(DeviceOutputTypes.Discrete, 3))
         Assert.Equal(-1.0F, clsDeviceMonitorGauge.ConvertRegisterValue(DeviceOutputTypes.TempC, &HFFEC))
@@ -143,7 +143,7 @@ Public Class GaugeTests
     End Function
 
     <Fact>
-    Public Sub Job11_GaugesOnScreen()
+    Public Sub Gauges_OnScreen()
         Using frm As New Form With {.Size = New Size(1000, 600)}
             Dim G = ShowGauges(frm, "Gateway", 1, DeviceOutputTypes.mA_420, clsDeviceMonitorGaugeSettings.GaugeStyles.Dial,
                 "Node 1", 2, DeviceOutputTypes.TempC, clsDeviceMonitorGaugeSettings.GaugeStyles.Bar,
@@ -190,7 +190,7 @@ Public Class GaugeTests
     End Function
 
     <Fact>
-    Public Sub Job11_EmptyLabelsLeaveTheDialWhole()
+    Public Sub Gauges_EmptyLabelsLeaveTheDialWhole()
         Using frm As New Form
             Dim g = clsDeviceMonitorGauge.GetMultiGaugePanel(0)
             frm.Controls.Add(g)
@@ -209,7 +209,7 @@ Public Class GaugeTests
     End Sub
 
     <Fact>
-    Public Sub Job11_Rules_NoneHiddenLabelsRangesAndColours()
+    Public Sub Gauges_NoneHiddenLabelsRangesAndColours()
         Using frm As New Form With {.Size = New Size(1000, 600)}
             Dim G = ShowGauges(frm, "Gateway", 1, DeviceOutputTypes.None, clsDeviceMonitorGaugeSettings.GaugeStyles.Dial,
                 "", 2, DeviceOutputTypes.Volts, clsDeviceMonitorGaugeSettings.GaugeStyles.Bar)

@@ -29,7 +29,7 @@ Public Class HttpPushTests
     End Function
 
     <Fact>
-    Public Sub Job13_ParseSortsAPushByKey()
+    Public Sub Parse_SortsAPushByKey()
         Dim p = clsHttpPush.Parse(HttpUtility.ParseQueryString(sPUSH))
         Assert.Equal("345", p.Registers("12"))
         Assert.Equal("9", p.Registers("13"))
@@ -64,7 +64,7 @@ Public Class HttpPushTests
     End Sub
 
     <Fact>
-    Public Sub Job14_LogToDBStoresThePushItsParametersAndResponse()
+    Public Sub LogToDB_StoresThePushItsParametersAndResponse()
         LoadSchema("J14_")
         Dim req As New HttpRequest("", "http://127.0.0.1/push.aspx", sPUSH)
         Dim oLog As New clsHttpLogging(clsHttpPush.Parse(req.QueryString), sConn, "")
@@ -111,7 +111,7 @@ Public Class HttpPushTests
     End Sub
 
     <Fact>
-    Public Sub Job15_LogToFileWritesTheRequestAndEntries()
+    Public Sub LogToFile_WritesTheRequestAndEntries()
         Dim sFile = Path.GetTempFileName
         Try
             Dim req As New HttpRequest("", "http://127.0.0.1/push.aspx", "id=7&reg12=345")
@@ -136,7 +136,7 @@ Public Class HttpPushTests
     End Sub
 
     <Fact>
-    Public Sub Job16_MultihopPushParsesAndLogsItsDevices()
+    Public Sub MultihopPush_ParsesAndLogsItsDevices()
         Dim m As New clsMultihopPush(sMULTIHOP)
         Dim d = m.Devices.Single
         Assert.Equal("ab12", d.DeviceAddress)
@@ -167,7 +167,7 @@ Public Class HttpPushTests
     End Sub
 
     <Fact>
-    Public Sub Job17_ClearItMarksPushCommandsProcessed()
+    Public Sub ClearIt_MarksPushCommandsProcessed()
         LoadSchema("J17_")
         For Each sCmd In {"a", "b", "c"}
             Database.SQL.InsertRow(sConn, New Object() {"J17_PushCmd", "Command", sCmd, "Processed", 0})

@@ -3,7 +3,7 @@ Imports libMELNENO.MELNENO.Modbus
 Public Class ModbusTests
 
     <Fact>
-    Public Sub Job1_BuildsEachFrameWithItsCrc()
+    Public Sub GetModbusCommand_BuildsEachFrameWithItsCrc()
         Dim c As New clsModbusCommand
         c.Initx03_ReadHoldingRegister(0, 2)
         Assert.Equal("010300000002C40B", c.GetModbusCommand)
@@ -26,7 +26,7 @@ Public Class ModbusTests
     End Sub
 
     <Fact>
-    Public Sub Job2_ParsesRepliesBackIntoCommands()
+    Public Sub Parse_RepliesBackIntoCommands()
         Dim r = clsModbusCommand.Parse("010304000A0014DA3E")
         Assert.Equal(ModbusCommands.x03_ReadHoldingRegister, r.CommandType)
         Assert.Equal(New List(Of Integer) From {10, 20}, r.RegisterValues)
@@ -59,7 +59,7 @@ Public Class ModbusTests
     End Sub
 
     <Fact>
-    Public Sub Job2_FunctionCodesAndBaseAddress()
+    Public Sub FunctionCodesAndBaseAddress()
         Assert.Equal(&H10, clsModbusCommand.ToFunctionCode(ModbusCommands.x10_WriteMultipleRegisters))
         Assert.Equal(300, clsModbusCommand.ToFunctionCode(ModbusCommands.ErrorResponse))
         Assert.Equal(-1, clsModbusCommand.ToFunctionCode(ModbusCommands.Undefined))

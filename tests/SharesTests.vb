@@ -1,7 +1,7 @@
 Public Class SharesTests
 
     <Fact>
-    Public Sub Job3_HexAndChecksumHelpers()
+    Public Sub HexAndChecksumHelpers()
         Assert.Equal(&HE181, Shares.CRC(New Byte() {1, 2}, 2))
         Assert.Equal("010300000002C40B", Shares.AppendCRC("010300000002"))
         Assert.Equal(New Byte() {&H1A, &HFF}, Shares.str2hex("1aFF"))
@@ -29,7 +29,7 @@ Public Class SharesTests
     End Sub
 
     <Fact>
-    Public Sub Job4_TextHelpers()
+    Public Sub TextHelpers()
         Assert.True(Shares.ToBoolean(" Yes "))
         Assert.False(Shares.ToBoolean("no", True))
         Assert.True(Shares.ToBoolean("maybe", True))
@@ -48,7 +48,7 @@ Public Class SharesTests
     End Sub
 
     <Fact>
-    Public Sub Job4_DateAndTimeStrings()
+    Public Sub DateAndTimeStrings()
         Dim sBefore, sTime, sDate As String
         Do
             sBefore = Now.ToString("yyyyMMdd HHmmss")
@@ -66,7 +66,7 @@ Public Class SharesTests
     End Class
 
     <Fact>
-    Public Sub Job5_SerializesSettingsFiles()
+    Public Sub Serialization_WritesAndReadsSettingsFiles()
         Dim sFile = Path.GetTempFileName()
         Try
             Serialization.Serialize(New Sample With {.Name = "gauge", .Values = New List(Of Integer) From {4, 20}}, sFile)

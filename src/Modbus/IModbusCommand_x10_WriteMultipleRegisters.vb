@@ -1,6 +1,3 @@
-Imports System.Collections.Generic
-
-
 Namespace Modbus
 ''' <summary>
 ''' Function &amp;H10 writes the listed values to consecutive registers, starting at the start

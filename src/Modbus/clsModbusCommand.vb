@@ -181,8 +181,7 @@ Namespace Modbus
                 Case ModbusCommands.x68_MasterModeTimeDelay
                     oS.Append(Shares.Pad(Hex(Timeout), True, 2, "0"c))
             End Select
-            Dim sNewCmd As String = Shares.AppendCRC(oS.ToString)
-            Return sNewCmd
+            Return Shares.AppendCRC(oS.ToString)
         End Function
         ''' <summary>
         ''' Each interface's GetModbusCommand maps to the shared builder; the frame depends only on
@@ -230,7 +229,7 @@ Namespace Modbus
             Dim sN As String = InType.ToString
             Select Case InType
                 Case ModbusCommands.ErrorResponse
-                    rC = 300
+                    rC = ModbusCommands.ErrorResponse
                 Case Else
                     If Len(sN) > 2 Then
                         If Mid(sN, 1, 1).ToLower = "x" Then
@@ -252,17 +251,17 @@ Namespace Modbus
             Dim rC As ModbusCommands = ModbusCommands.Undefined
             Try
                 Select Case iCode
-                    Case &H83
+                    Case ModbusErrorCodes.x83_ReadHoldingRegister
                         rC = ModbusCommands.ErrorResponse
-                    Case &H86
+                    Case ModbusErrorCodes.x86_WriteSingleRegister
                         rC = ModbusCommands.ErrorResponse
-                    Case &H90
+                    Case ModbusErrorCodes.x90_WriteMultipleRegisters
                         rC = ModbusCommands.ErrorResponse
-                    Case &HC1 To &HC3
+                    Case ModbusErrorCodes.xC1_WriteSystemControl To ModbusErrorCodes.xC3_UnsolicitedResponse
                         rC = ModbusCommands.ErrorResponse
-                    Case &HC6
+                    Case ModbusErrorCodes.xC6_SystemStatus
                         rC = ModbusCommands.ErrorResponse
-                    Case &HE4 To &HE8
+                    Case ModbusErrorCodes.xE4_WriteIOPointLink To ModbusErrorCodes.xE8_MasterModeTimeDelay
                         rC = ModbusCommands.ErrorResponse
                     Case Else
                         rC = CType(iCode, ModbusCommands)
@@ -276,8 +275,7 @@ Namespace Modbus
         ''' Keeps the last three decimal digits, e.g. 40001 gives 1 and 1234 gives 234.
         ''' </summary>
         Public Shared Function GetBaseAddress(ByVal iAddress As Integer) As Integer
-            Dim rC As Integer = iAddress Mod 1000
-            Return rC
+            Return iAddress Mod 1000
         End Function
 
         ''' <summary>
@@ -311,16 +309,12 @@ Namespace Modbus
                             Dim iRegsExpected As Integer = Val("&H" & Mid(sInput, 5, 2)) / 2
                             rC.Initx03_ReadHoldingRegister(0, iRegsExpected)
                             Dim sSub As String = Mid(sInput, 7)
-                            Dim iPos As Integer
                             Dim iReg As Integer
                             rC.RegisterValues = New List(Of Integer)
                             ' Each register is four hex digits from character 7 on. The data must
-                            ' hold 4 times the count of digits or the conversion throws. After the
-                            ' next line, iPos holds the register value, not a position.
+                            ' hold 4 times the count of digits or the conversion throws.
                             For iReg = 1 To iRegsExpected
-                                iPos = (iReg - 1) * 4
-                                iPos = CInt("&H" & Mid(sSub, iPos + 1, 4))
-                                rC.RegisterValues.Add(iPos)
+                                rC.RegisterValues.Add(CInt("&H" & Mid(sSub, (iReg - 1) * 4 + 1, 4)))
                             Next
                         End If
                     Case ModbusCommands.x06_WriteSingleRegister

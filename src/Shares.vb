@@ -25,12 +25,10 @@ Public Class Shares
         Dim dMax As Double = 2 ^ iBitWidth
         Select Case dMax
             Case 0
-                dMax = Double.PositiveInfinity
+                Return Double.PositiveInfinity
             Case Else
-                dMax = dVal / dMax * 100.0
+                Return dVal / dMax * 100.0
         End Select
-
-        Return dMax
     End Function
 
 
@@ -39,13 +37,10 @@ Public Class Shares
     ''' -2, &amp;H8000 gives -32768 and &amp;H7FFF gives 32767.
     ''' </summary>
     Public Shared Function ToSigned16(ByVal iValue As Integer) As Integer
-        Dim iSign As Integer = 1
-
         If (iValue And &H8000) Then
-            iSign = -1
-            Return (Shares.TwosComplement(iValue, 16) * iSign)
+            Return -Shares.TwosComplement(iValue, 16)
         Else
-            Return ((iValue And &H7FFF) * iSign)
+            Return iValue And &H7FFF
         End If
     End Function
 
@@ -108,8 +103,6 @@ Public Class Shares
         Dim tmpbuf(Len(str) - 1) As Byte   ''temporary buffer of nibbles
         Dim buf(Len(str) \ 2 - 1) As Byte    ''final buffer of bytes, half the size of temporary buffer
         Dim y, x As Integer
-        y = 0
-        x = 0
 
         For y = 0 To str.Length - 1
             Select Case str(y) 'convert to nibble
@@ -194,13 +187,7 @@ Public Class Shares
     ''' Returns {opening, closing}.
     ''' </summary>
     Public Shared Function GetSurrounds(ByVal InType As SurroundTypes) As String()
-        Dim sRv() As String
-        Dim sChars(1) As String
-
-        sChars(0) = ""
-        sChars(1) = ""
-
-        sRv = sChars
+        Dim sRv() As String = {"", ""}
 
         Select Case InType
             Case SurroundTypes.AngleBraces
@@ -278,14 +265,13 @@ Public Class Shares
         Dim sRv As String = Nothing
 
         If Len(sHexLine) > 0 Then
-            Dim i As Integer, s As String
-            Dim s2 As String = sHexLine
-            If Mid(s2, 1, 1) = ":" Then s2 = Mid(s2, 2)
+            Dim i As Integer
+            Dim sBytes As String = sHexLine
+            If Mid(sBytes, 1, 1) = ":" Then sBytes = Mid(sBytes, 2)
             Dim iSum As Integer = 0
 
-            For i = 1 To Len(s2) Step 2
-                s = Mid(s2, i, 2)
-                iSum += CInt("&H" & s)
+            For i = 1 To Len(sBytes) Step 2
+                iSum += CInt("&H" & Mid(sBytes, i, 2))
             Next
 
             sRv = Hex(TwosComplement(iSum, 8)).PadLeft(2, "0")

@@ -65,16 +65,10 @@ Public Class clsDeviceMonitorGauge
                 With CProps
                     Dim MinValue As Integer = CInt(.MinValue)
                     Dim MaxValue As Integer = CInt(.MaxValue)
-                    Dim iR1W1 As Integer = CInt(.Range1Start)
                     Dim iR1W2 As Integer = CInt(.Range1End)
                     Dim iR2W1 As Integer = CInt(.Range2Start)
-                    Dim iR2W2 As Integer = CInt(.Range2End)
-                    Dim bUseR1 As Boolean = .Range1Enabled
-                    Dim bUseR2 As Boolean = .Range2Enabled
                     Dim iMajStepVal As Integer = CInt(.ScaleLinesMajorStepValue)
                     Dim iMinNumOf As Integer = .ScaleLinesMinorNumOf
-                    Dim iNum1stLine As Integer = .ScaleNumbersStartScaleLine
-                    Dim iNumEveryNLines As Integer = .ScaleNumbersStepScaleLines
                     With InTherm
                         'Update the gauge
                         Dim bVis As Boolean = .Visible
@@ -361,13 +355,9 @@ Public Class clsDeviceMonitorGauge
             End If
 
             'Calculate a new scaling factor.
-            dScaleMult = (dW / CDbl(209))
-            dScaleMult = (dH / CDbl(165))
-
             ' Scale is measured against a 209x165 design size, and the larger of the two ratios
             ' wins. For the fitted 452.6x357 box that is max(2.166, 2.164) ≈ 2.166.
-            If dScaleMult < dW / CDbl(209) Then dScaleMult = dW / CDbl(209)
-            If dScaleMult < dH / CDbl(165) Then dScaleMult = dH / CDbl(165)
+            dScaleMult = Math.Max(dW / 209, dH / 165)
 
             ' The fitted size only drives the scale factor. The centre, the on/off position and
             ' the final Size all use the full requested width and height.
@@ -440,9 +430,7 @@ Public Class clsDeviceMonitorGauge
             With .OnOff
                 ' The on/off indicator is centred in the full requested box using its current
                 ' size.
-                Dim OnOffX As Integer = CInt((dW - .Width) / 2)
-                Dim OnOffY As Integer = CInt((dH - .Height) / 2)
-                .Location = New Point(OnOffX, OnOffY)
+                .Location = New Point(CInt((dW - .Width) / 2), CInt((dH - .Height) / 2))
             End With
 
             .Size = New Size(dW, dH)
@@ -459,7 +447,7 @@ Public Class clsDeviceMonitorGauge
         fAtt = CSng(iDefault * dMult)
     End Sub
     Private Shared Sub Adjust(ByRef dAtt As Double, dMult As Double, iDefault As Integer)
-        dAtt = CDbl(iDefault * dMult)
+        dAtt = iDefault * dMult
     End Sub
 
     Public Shared Function GetGaugeType(ByVal sText As String, Optional _Default As DeviceOutputTypes = DeviceOutputTypes.None) As DeviceOutputTypes
@@ -546,7 +534,6 @@ Public Class clsDeviceMonitorGauge
     ''' A non-empty sVersion switches both to the preset paths for that version.
     ''' </summary>
     Private Shared Function GetSettingsFile(iVer As Integer, Optional sVersion As String = Nothing) As String
-        GetSettingsFile = Nothing
         Dim aRet() As String = New String(1) {}
         aRet(0) = clsDeviceMonitorGaugeSettings.SettingsFileGauges()
         aRet(1) = clsDeviceMonitorSettings.SettingsFileIO()
@@ -601,7 +588,6 @@ Public Class clsDeviceMonitorGauge
         SW.WriteLine(sDesc & Space(1) & sVal)
     End Sub
     Public Shared Function LoadGaugeSettings(pnlParent As System.Windows.Forms.Panel, UctGauges As List(Of libGauges.ctlMultiGauge), Optional sVersion As String = Nothing) As clsDeviceMonitorGaugeSettingsList
-        LoadGaugeSettings = Nothing
         Dim CGauges As clsDeviceMonitorGaugeSettingsList = LoadGaugeSettings(sVersion)
         If CGauges IsNot Nothing Then
             ' Ranges are loaded only when at least one gauge setting exists. The settings list is
@@ -665,18 +651,14 @@ Public Class clsDeviceMonitorGauge
                     ' style.
                     UctGauges.Item(n).Visible = .Style <> DeviceOutputTypes.None
                     UctGauges.Item(n).OnOff.Visible = .GaugeStyle = clsDeviceMonitorGaugeSettings.GaugeStyles.OnOff
-                    Dim iThermWidth As Integer = 35
                     With UctGauges.Item(n).Therm
-                        With CGauges.Item(n)
-                            '2011-06-23: Move this up here so that if something fails, we'll at least get a BAR
-                            Select Case CGauges.Item(n).GaugeStyle
-                                Case clsDeviceMonitorGaugeSettings.GaugeStyles.Bar
-                                    UctGauges.Item(n).SetThermometerParams(False)
-                                Case clsDeviceMonitorGaugeSettings.GaugeStyles.Tank
-                                    UctGauges.Item(n).SetTankParams()
-                                    iThermWidth = 75
-                            End Select
-                        End With
+                        '2011-06-23: Move this up here so that if something fails, we'll at least get a BAR
+                        Select Case CGauges.Item(n).GaugeStyle
+                            Case clsDeviceMonitorGaugeSettings.GaugeStyles.Bar
+                                UctGauges.Item(n).SetThermometerParams(False)
+                            Case clsDeviceMonitorGaugeSettings.GaugeStyles.Tank
+                                UctGauges.Item(n).SetTankParams()
+                        End Select
                         .Visible = bIsThermOrTank
                     End With
                     If .GaugeStyle = clsDeviceMonitorGaugeSettings.GaugeStyles.Dial Then
@@ -704,7 +686,7 @@ Public Class clsDeviceMonitorGauge
 #Region "Get Data"
     Public Shared Function ConvertRegisterValue(ByVal InType As DeviceOutputTypes, ByVal iValue As Integer) As Single
         Dim dRet As Double = 0
-        Dim iPercent As Double = Shares.AsPercentage(Val(iValue), 16)
+        Dim dPercent As Double = Shares.AsPercentage(iValue, 16)
         Select Case InType
             Case DeviceOutputTypes.Discrete
                 ' Only the low bit counts: 2 gives 0 and 3 gives 1.
@@ -715,10 +697,10 @@ Public Class clsDeviceMonitorGauge
                 End If
             Case DeviceOutputTypes.mA_020
                 ' With the percentage on a 0 to 100 scale, 100 gives 20 mA and 50 gives 10 mA.
-                dRet = iPercent * 0.2
+                dRet = dPercent * 0.2
             Case DeviceOutputTypes.mA_420
                 ' 0 gives 4 mA, 50 gives 12 mA and 100 gives 20 mA.
-                dRet = 4 + (iPercent * 0.16)
+                dRet = 4 + (dPercent * 0.16)
             Case DeviceOutputTypes.RelativeHumidity
                 ' The register holds hundredths of a percent, so 4550 gives 45.5.
                 dRet = iValue / 100
@@ -731,10 +713,10 @@ Public Class clsDeviceMonitorGauge
                 dRet = Shares.ToSigned16(iValue) / 2
             Case DeviceOutputTypes.Volts
                 ' 100 gives 10 V.
-                dRet = iPercent / 10
+                dRet = dPercent / 10
             Case Else
                 ' Analog, RawValue, DoubleType and None pass the register through unscaled.
-                dRet = Val(iValue)
+                dRet = iValue
         End Select
 
         Return CSng(dRet)
@@ -766,8 +748,7 @@ Public Class clsDeviceMonitorGauge
     ''' </summary>
     Public Shared Function FormatValueWithUnits(ByVal iRegisterValue As Integer, ByVal IOType As DeviceOutputTypes) As String
         Dim fVal As Single = clsDeviceMonitorGauge.ConvertRegisterValue(IOType, iRegisterValue)
-        Dim sRet As String = clsDeviceMonitorGauge.FormatValueWithUnits(fVal, IOType)
-        Return sRet
+        Return clsDeviceMonitorGauge.FormatValueWithUnits(fVal, IOType)
     End Function
     Public Shared Function FormatValueWithUnits(ByVal fVal As Single, ByVal IOType As DeviceOutputTypes) As String
         ' ToString uses the current culture, so the decimal separator follows regional settings.

@@ -77,20 +77,12 @@ Namespace DX80
         End Property
 
         Public Shared Function IsIOSettingsFile(ByVal sPath As String, ByVal bIntegrityCheck As Boolean) As Boolean
-            Dim isFile As Boolean = False
-            If QuickFileCheck(sPath, sIO_SETTINGS_SUFFIX) Then
-                isFile = True
-            End If
-            Return isFile
+            Return QuickFileCheck(sPath, sIO_SETTINGS_SUFFIX)
 
         End Function
 
         Public Shared Function IsGaugeSettingsFile(ByVal sPath As String, ByVal bIntegrityCheck As Boolean) As Boolean
-            Dim isFile As Boolean = False
-            If QuickFileCheck(sPath, sGAUGE_SETTINGS_SUFFIX) Then
-                isFile = True
-            End If
-            Return isFile
+            Return QuickFileCheck(sPath, sGAUGE_SETTINGS_SUFFIX)
 
         End Function
 
@@ -157,10 +149,10 @@ Namespace DX80
         ''' missing, the result is an empty list.
         ''' </summary>
         Public Shared Function PresetsAvailable(ByVal bIntegrityCheck As Boolean) As clsDeviceMonitorPresetList
-            Dim pslA As clsDeviceMonitorPresetList
+            Dim pslPresets As clsDeviceMonitorPresetList
             Dim diPresets As IO.DirectoryInfo
 
-            pslA = New clsDeviceMonitorPresetList
+            pslPresets = New clsDeviceMonitorPresetList
             diPresets = New IO.DirectoryInfo(PresetsDirectory)
 
             If diPresets.Exists Then
@@ -168,36 +160,35 @@ Namespace DX80
                 ' follow whatever the file system returns.
                 Dim fiAry() As System.IO.FileInfo = diPresets.GetFiles
                 Dim fiChk As IO.FileInfo
-                Dim sChkPath1 As String
+                Dim sIOPath As String
                 For Each fiChk In fiAry
-                    sChkPath1 = fiChk.FullName
-                    If IsIOSettingsFile(sChkPath1, False) Then
-                        Dim sChkPath2 As String = MatchGaugeSettingsFile(sChkPath1)
+                    sIOPath = fiChk.FullName
+                    If IsIOSettingsFile(sIOPath, False) Then
+                        Dim sGaugePath As String = MatchGaugeSettingsFile(sIOPath)
                         Dim sChkName As String
-                        If System.IO.File.Exists(sChkPath2) Then
+                        If System.IO.File.Exists(sGaugePath) Then
                             Dim bIsValid As Boolean = True
                             If (bIntegrityCheck) Then
                                 'With full integrity checks on, a preset is valid only when both the IOSettings and GaugeSettings files pass
-                                bIsValid = bIsValid And IsIOSettingsFile(sChkPath1, True)
-                                bIsValid = bIsValid And IsGaugeSettingsFile(sChkPath2, True)
+                                bIsValid = bIsValid And IsIOSettingsFile(sIOPath, True)
+                                bIsValid = bIsValid And IsGaugeSettingsFile(sGaugePath, True)
 
                             End If
                             If bIsValid Then
-                                sChkName = GetPresetName(sChkPath1)
-                                pslA.Add(New clsDeviceMonitorPreset(sChkName, sChkPath1, sChkPath2))
+                                sChkName = GetPresetName(sIOPath)
+                                pslPresets.Add(New clsDeviceMonitorPreset(sChkName, sIOPath, sGaugePath))
                             End If
                         End If
                     End If
                 Next
             End If
 
-            Return pslA
+            Return pslPresets
 
         End Function
 
         Public Shared Sub InitDevicePresets(ByVal cboIn As System.Windows.Forms.ComboBox)
-            Dim pslA As clsDeviceMonitorPresetList
-            Dim prsG As clsDeviceMonitorPreset
+            Dim prsPreset As clsDeviceMonitorPreset
             With cboIn
                 ' "Custom" always sits at index 0, so preset names start at index 1. A preset
                 ' saved under the name "Custom" shows up as a second entry with the same text.
@@ -205,23 +196,18 @@ Namespace DX80
                 .Items.Add("Custom")
                 ' Integrity checks are off here, so the list only needs both files of each pair to
                 ' exist.
-                pslA = PresetsAvailable(False)
-                For Each prsG In pslA
-                    .Items.Add(prsG.Name)
+                For Each prsPreset In PresetsAvailable(False)
+                    .Items.Add(prsPreset.Name)
                 Next
             End With
         End Sub
 
         Public Shared Function PresetExists(ByVal sPresetName As String) As Boolean
-            Dim prsExists As Boolean = False
             ' Both paths are built from the name alone. A preset counts as existing only when both
             ' files of the pair are present, and neither file's content is checked.
             Dim sIOSettingsFile As String = GetIOSettingsFilePath(sPresetName)
             Dim sGaugeSettingsFile As String = MatchGaugeSettingsFile(sIOSettingsFile)
-            If (System.IO.File.Exists(sIOSettingsFile) AndAlso System.IO.File.Exists(sGaugeSettingsFile)) Then
-                prsExists = True
-            End If
-            PresetExists = prsExists
+            Return System.IO.File.Exists(sIOSettingsFile) AndAlso System.IO.File.Exists(sGaugeSettingsFile)
         End Function
 
     End Class
@@ -239,15 +225,15 @@ Namespace DX80
 
 #End Region ' constants
 
-        Private iMin As Single
-        Private iMax As Single
-        Private iSLMajStepVal As Single
+        Private fMin As Single
+        Private fMax As Single
+        Private fSLMajStepVal As Single
         Private iSLMinorNum As Integer
         Private iSNStart As Integer
         Private iSNStep As Integer
         Private bRng1, bRng2 As Boolean
         Private fRng1St, fRng1End, fRng2St, fRng2End, fRngScalar As Single
-        Private Type1 As DeviceOutputTypes
+        Private tIOType As DeviceOutputTypes
         Private bAnim As Boolean
         Private iAnimInt As Integer
         Private fAnimInc As Single
@@ -258,28 +244,28 @@ Namespace DX80
 
         Public Property MinValue() As Single
             Get
-                MinValue = iMin
+                MinValue = fMin
             End Get
             Set(ByVal value As Single)
-                iMin = value
+                fMin = value
             End Set
         End Property
 
         Public Property MaxValue() As Single
             Get
-                MaxValue = iMax
+                MaxValue = fMax
             End Get
             Set(ByVal value As Single)
-                iMax = value
+                fMax = value
             End Set
         End Property
 
         Public Property ScaleLinesMajorStepValue() As Single
             Get
-                ScaleLinesMajorStepValue = iSLMajStepVal
+                ScaleLinesMajorStepValue = fSLMajStepVal
             End Get
             Set(ByVal value As Single)
-                iSLMajStepVal = value
+                fSLMajStepVal = value
             End Set
         End Property
 
@@ -375,10 +361,10 @@ Namespace DX80
 
         Public Property IOType() As DeviceOutputTypes
             Get
-                IOType = Type1
+                IOType = tIOType
             End Get
             Set(ByVal value As DeviceOutputTypes)
-                Type1 = value
+                tIOType = value
             End Set
         End Property
 
@@ -428,14 +414,10 @@ Namespace DX80
         ''' before use.
         ''' </summary>
         Public Overloads Function Item(ByVal InType As DeviceOutputTypes) As clsDeviceMonitorGaugeProperties
-            Dim InProp As clsDeviceMonitorGaugeProperties = Nothing
-            For Each sIn As clsDeviceMonitorGaugeProperties In Me
-                If sIn.IOType = InType Then
-                    InProp = sIn
-                    Exit For
-                End If
+            For Each CProp As clsDeviceMonitorGaugeProperties In Me
+                If CProp.IOType = InType Then Return CProp
             Next
-            Item = InProp
+            Return Nothing
         End Function
     End Class
 

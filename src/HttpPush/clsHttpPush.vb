@@ -62,9 +62,7 @@ Namespace HttpPush
         ''' prefix, such as "reg" or "event", falls through to the exact-name check and ends up in
         ''' Unknowns. Empty keys are ignored.
         ''' </summary>
-        Public Sub AddParam(ByVal sInKey As String, ByVal sInValue As String)
-            Dim sKey As String = sInKey
-            Dim sValue As String = sInValue
+        Public Sub AddParam(ByVal sKey As String, ByVal sValue As String)
             If Len(sKey) > 0 Then
                 Dim bAddResponse As Boolean = False
 
@@ -242,7 +240,7 @@ Namespace HttpPush
 
             For Each sKey In colInput.AllKeys
                 If Len(sKey) > 0 Then
-                    RetVal.AddParam(sKey, If(colInput(sKey) Is Nothing, "", colInput(sKey).ToString).ToString)
+                    RetVal.AddParam(sKey, If(colInput(sKey), ""))
                 End If
             Next
 

@@ -18,7 +18,7 @@ Namespace HttpPush
 
         Public Sub New(ByVal colInput As NameValueCollection)
 
-            InitC(colInput)
+            InitFromCollection(colInput)
 
         End Sub
 
@@ -34,10 +34,10 @@ Namespace HttpPush
 
 
             If Len(sQueryString) > 0 Then
-                For Each sStr In sQueryString.Split(CChar("&"))
+                For Each sStr In sQueryString.Split("&"c)
                     If Len(sStr) > 0 Then
                         iPos = InStr(sStr, "=")
-                        If iPos > 0 AndAlso iPos > 1 AndAlso iPos < Len(sStr) Then
+                        If iPos > 1 AndAlso iPos < Len(sStr) Then
                             colInput.Add(Mid(sStr, 1, iPos - 1), Mid(sStr, iPos + 1))
                         Else
                             colInput.Add(sStr, "")
@@ -46,7 +46,7 @@ Namespace HttpPush
                 Next
             End If
 
-            InitC(colInput)
+            InitFromCollection(colInput)
 
         End Sub
 
@@ -60,7 +60,7 @@ Namespace HttpPush
         ''' pick device or command; other keys are ignored. For a repeated key only the first value
         ''' is parsed.
         ''' </summary>
-        Private Sub InitC(ByVal colInput As NameValueCollection)
+        Private Sub InitFromCollection(ByVal colInput As NameValueCollection)
             Dim sKey As String
             Dim sPrefix As String
             Dim Dev As clsMultihopDevice
@@ -91,7 +91,7 @@ Namespace HttpPush
         ''' prefix, so "A_" gives "A_MhDevices". Devices with an empty address are skipped.
         ''' </summary>
         Public Sub LogItPlease(ByVal sConn As String, ByVal sTable As String, ByVal iKeyID As Long)
-            Dim ODev As clsMultihopDevice
+            Dim oDev As clsMultihopDevice
             Dim sSelQuery As String
             Dim oMHDevicesColumns() As Object
             Dim oDT As DataTable
@@ -100,16 +100,16 @@ Namespace HttpPush
             Dim oSSTable As DataTable
             Dim sSSQuery, sSiteSurveyTable As String
             Dim oSSColumns() As Object
-            Dim oORegister As clsMultihopPushRegister
+            Dim oRegister As clsMultihopPushRegister
             Dim oRegTable As DataTable
             Dim sRegQuery, sRegsTable As String
             Dim oRegColumns() As Object
 
-            For Each ODev In Devices
-                If Len(ODev.DeviceAddress) > 0 Then
+            For Each oDev In Devices
+                If Len(oDev.DeviceAddress) > 0 Then
                     ' Addresses are stored and matched in upper case, so "ab12" and "AB12" resolve
                     ' to the same device row.
-                    sUpperAddress = ODev.DeviceAddress.ToUpper
+                    sUpperAddress = oDev.DeviceAddress.ToUpper
 
                     sSelQuery = String.Format("SELECT * FROM {0}MhDevices WHERE Address='{1}'", sTable, sUpperAddress.Replace("'", "''"))
 
@@ -129,16 +129,16 @@ Namespace HttpPush
 
                     sUpdate = ""
 
-                    sUpdate &= FormatUpdate("[Name]", ODev.DeviceName, iKeyID)
-                    sUpdate &= FormatUpdate("[Type]", ODev.DeviceType, iKeyID)
-                    sUpdate &= FormatUpdate("[LcdEeprom]", ODev.LcdEeprom, iKeyID)
-                    sUpdate &= FormatUpdate("[LcdFirmware]", ODev.LcdFirmware, iKeyID)
-                    sUpdate &= FormatUpdate("[Model]", ODev.ModelNumber, iKeyID)
-                    sUpdate &= FormatUpdate("[RfEeprom]", ODev.RfEeprom, iKeyID)
-                    sUpdate &= FormatUpdate("[RfFirmware]", ODev.RfFirmware, iKeyID)
-                    sUpdate &= FormatUpdate("[Serial]", ODev.SerialNumber, iKeyID)
-                    sUpdate &= FormatUpdate("[Slid]", ODev.SlaveId, iKeyID)
-                    sUpdate &= FormatUpdate("[Health]", ODev.Health, iKeyID)
+                    sUpdate &= FormatUpdate("[Name]", oDev.DeviceName, iKeyID)
+                    sUpdate &= FormatUpdate("[Type]", oDev.DeviceType, iKeyID)
+                    sUpdate &= FormatUpdate("[LcdEeprom]", oDev.LcdEeprom, iKeyID)
+                    sUpdate &= FormatUpdate("[LcdFirmware]", oDev.LcdFirmware, iKeyID)
+                    sUpdate &= FormatUpdate("[Model]", oDev.ModelNumber, iKeyID)
+                    sUpdate &= FormatUpdate("[RfEeprom]", oDev.RfEeprom, iKeyID)
+                    sUpdate &= FormatUpdate("[RfFirmware]", oDev.RfFirmware, iKeyID)
+                    sUpdate &= FormatUpdate("[Serial]", oDev.SerialNumber, iKeyID)
+                    sUpdate &= FormatUpdate("[Slid]", oDev.SlaveId, iKeyID)
+                    sUpdate &= FormatUpdate("[Health]", oDev.Health, iKeyID)
 
                     ' The UPDATE runs only if at least one field qualified. Mid(..., 2) drops the
                     ' leading comma that FormatUpdate adds.
@@ -150,11 +150,11 @@ Namespace HttpPush
 
                     sUpdate = ""
 
-                    sUpdate &= FormatUpdate("[Green]", ODev.SiteSurvey.Greens.ToString, iKeyID)
-                    sUpdate &= FormatUpdate("[Yellow]", ODev.SiteSurvey.Yellows.ToString, iKeyID)
-                    sUpdate &= FormatUpdate("[Red]", ODev.SiteSurvey.Reds.ToString, iKeyID)
-                    sUpdate &= FormatUpdate("[Miss]", ODev.SiteSurvey.Misses.ToString, iKeyID)
-                    sUpdate &= FormatUpdate("[Time]", ODev.SiteSurvey.TimeStamp, iKeyID)
+                    sUpdate &= FormatUpdate("[Green]", oDev.SiteSurvey.Greens.ToString, iKeyID)
+                    sUpdate &= FormatUpdate("[Yellow]", oDev.SiteSurvey.Yellows.ToString, iKeyID)
+                    sUpdate &= FormatUpdate("[Red]", oDev.SiteSurvey.Reds.ToString, iKeyID)
+                    sUpdate &= FormatUpdate("[Miss]", oDev.SiteSurvey.Misses.ToString, iKeyID)
+                    sUpdate &= FormatUpdate("[Time]", oDev.SiteSurvey.TimeStamp, iKeyID)
 
                     If Len(sUpdate) > 0 Then
                         sSiteSurveyTable = sTable & "MhSiteSurv"
@@ -175,29 +175,29 @@ Namespace HttpPush
                         Database.SQL.ExecuteNonQuery(sConn, sSelQuery)
                     End If
 
-                    For Each oORegister In ODev.PushRegisters
+                    For Each oRegister In oDev.PushRegisters
                         sUpdate = ""
 
-                        sUpdate &= FormatUpdate("[RegType]", oORegister.RegisterType, iKeyID)
-                        sUpdate &= FormatUpdate("[RegUnits]", oORegister.Units, iKeyID)
-                        sUpdate &= FormatUpdate("[RegVal]", oORegister.Value, iKeyID)
-                        sUpdate &= FormatUpdate("[RegTime]", oORegister.Timestamp, iKeyID)
+                        sUpdate &= FormatUpdate("[RegType]", oRegister.RegisterType, iKeyID)
+                        sUpdate &= FormatUpdate("[RegUnits]", oRegister.Units, iKeyID)
+                        sUpdate &= FormatUpdate("[RegVal]", oRegister.Value, iKeyID)
+                        sUpdate &= FormatUpdate("[RegTime]", oRegister.Timestamp, iKeyID)
 
                         ' A register needs a non-empty ID because its rows are matched on both
                         ' DeviceID and RegID.
-                        If Len(sUpdate) > 0 AndAlso Len(oORegister.ID) > 0 Then
+                        If Len(sUpdate) > 0 AndAlso Len(oRegister.ID) > 0 Then
                             sRegsTable = sTable & "MhRegisters"
-                            sRegQuery = String.Format("SELECT * FROM {0} WHERE DeviceID={1} AND RegID='{2}'", sRegsTable, iDevID.ToString, oORegister.ID.ToString.Replace("'", "''"))
+                            sRegQuery = String.Format("SELECT * FROM {0} WHERE DeviceID={1} AND RegID='{2}'", sRegsTable, iDevID.ToString, oRegister.ID.Replace("'", "''"))
 
                             oRegTable = Database.SQL.GetTable(sConn, True, sRegQuery)
 
                             If oRegTable Is Nothing OrElse oRegTable.Rows.Count < 1 Then
-                                oRegColumns = New Object() {sRegsTable, "DeviceID", iDevID.ToString, "RegID", oORegister.ID.ToString}
+                                oRegColumns = New Object() {sRegsTable, "DeviceID", iDevID.ToString, "RegID", oRegister.ID}
 
                                 Database.SQL.InsertRow(sConn, oRegColumns)
                             End If
 
-                            sSelQuery = String.Format("UPDATE {0} SET {1} WHERE DeviceID={2} AND RegID='{3}'", sRegsTable, Mid(sUpdate, 2), iDevID.ToString, oORegister.ID.ToString.Replace("'", "''"))
+                            sSelQuery = String.Format("UPDATE {0} SET {1} WHERE DeviceID={2} AND RegID='{3}'", sRegsTable, Mid(sUpdate, 2), iDevID.ToString, oRegister.ID.Replace("'", "''"))
 
                             Database.SQL.ExecuteNonQuery(sConn, sSelQuery)
                         End If

@@ -289,8 +289,8 @@ Namespace HttpPush
             Dim dMax As Double
             Dim dSum As Double
 
-            dMin = Val(100) - Math.Abs(dTolerance)
-            dMax = Val(100) + Math.Abs(dTolerance)
+            dMin = 100 - Math.Abs(dTolerance)
+            dMax = 100 + Math.Abs(dTolerance)
             dSum = (dGreen + dYellow + dRed + dMisses)
             bReturn = True
             If dSum < dMin Then bReturn = False
@@ -349,10 +349,9 @@ Namespace HttpPush
         Public Sub FillVals(ByVal sPushString As String)
             Dim sID As String
             Dim oPushReg As clsMultihopPushRegister
-            sID = ""
             ' The id is what follows the first "=" of the first "_" piece. For "pushreg=5_val=12"
             ' it is "5". A piece with no "=" is used whole.
-            sID = sPushString.Split(CChar("_"))(0)
+            sID = sPushString.Split("_"c)(0)
             If sID.Contains("=") Then sID = sID.Substring(sID.IndexOf("=") + 1)
             ' A new register's ID is empty until the register's own FillVals reads its "pushreg"
             ' key. Until then later lookups for this id will not find it.
@@ -580,13 +579,13 @@ Namespace HttpPush
             Dim oVals() As Object
             Dim lID As Long
             ' Sets the Processed column of the push command table to 1.
-            oVals = New Object() {libMELNENO.MELNENO.Database.TableName(libMELNENO.MELNENO.Database.Tables.PushCmd, True, sTablePrefix), "Processed", "1"}
+            oVals = New Object() {Database.TableName(Database.Tables.PushCmd, True, sTablePrefix), "Processed", "1"}
             ' Only an id that parses as a whole number reaches the database. Any other id is
             ' silently ignored, so the row stays unprocessed.
             If Long.TryParse(_ID, lID) Then
                 ' The filter is built from the parsed number, not the raw text, so only digits and
                 ' a sign reach the SQL.
-                libMELNENO.MELNENO.Database.SQL.UpdateRow(sConnString, oVals, "ID=" & lID)
+                Database.SQL.UpdateRow(sConnString, oVals, "ID=" & lID)
             End If
         End Sub
 

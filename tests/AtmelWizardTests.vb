@@ -102,7 +102,7 @@ Public Class AtmelWizardTests
         ' The hidden option leads to the page that only allows going back.
         Ctl(Of RadioButton)("optStartupNone").Checked = True
         Click("cmdNext")
-        Assert.True(Ctl(Of Panel)("pnlPage1").Visible)
+        Assert.True(Ctl(Of Panel)("pnlNoOption").Visible)
         Assert.False(Ctl(Of Button)("cmdNext").Enabled)
         Click("cmdStartOver")
         Assert.True(Ctl(Of Panel)("pnlStartPage").Visible)

@@ -1,7 +1,7 @@
 Namespace Atmel
 
 ''' <summary>
-''' Flag values combine, e.g. Flash Or Eeprom = 3.
+''' Flag values combine, e.g. RfMicro Or LcdMicro = 3.
 ''' </summary>
 <Flags()> Public Enum DeviceTypes
     RfMicro = 1

@@ -49,8 +49,8 @@ Partial Class frmAtmelWizard
         Me.optStartupNone = New System.Windows.Forms.RadioButton()
         Me.optStartupSig = New System.Windows.Forms.RadioButton()
         Me.lblStartup = New System.Windows.Forms.Label()
-        Me.pnlPage1 = New System.Windows.Forms.Panel()
-        Me.Label2 = New System.Windows.Forms.Label()
+        Me.pnlNoOption = New System.Windows.Forms.Panel()
+        Me.lblNoOption = New System.Windows.Forms.Label()
         Me.pnlTabs.SuspendLayout()
         Me.btnpnlNavButtons.SuspendLayout()
         Me.pnlProgram.SuspendLayout()
@@ -58,7 +58,7 @@ Partial Class frmAtmelWizard
         Me.pnlProgFiles.SuspendLayout()
         Me.pnlCheckSig.SuspendLayout()
         Me.pnlStartPage.SuspendLayout()
-        Me.pnlPage1.SuspendLayout()
+        Me.pnlNoOption.SuspendLayout()
         Me.SuspendLayout()
         '
         'pnlTabs
@@ -70,7 +70,7 @@ Partial Class frmAtmelWizard
         Me.pnlTabs.Controls.Add(Me.pnlProgFiles)
         Me.pnlTabs.Controls.Add(Me.pnlCheckSig)
         Me.pnlTabs.Controls.Add(Me.pnlStartPage)
-        Me.pnlTabs.Controls.Add(Me.pnlPage1)
+        Me.pnlTabs.Controls.Add(Me.pnlNoOption)
         Me.pnlTabs.Dock = System.Windows.Forms.DockStyle.Fill
         Me.pnlTabs.GradientMode = System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal
         Me.pnlTabs.Location = New System.Drawing.Point(0, 0)
@@ -377,23 +377,23 @@ Partial Class frmAtmelWizard
         Me.lblStartup.TabIndex = 0
         Me.lblStartup.Text = "Please select a task:"
         '
-        'pnlPage1
+        'pnlNoOption
         '
-        Me.pnlPage1.BackColor = System.Drawing.Color.Transparent
-        Me.pnlPage1.Controls.Add(Me.Label2)
-        Me.pnlPage1.Location = New System.Drawing.Point(12, 417)
-        Me.pnlPage1.Name = "pnlPage1"
-        Me.pnlPage1.Size = New System.Drawing.Size(254, 36)
-        Me.pnlPage1.TabIndex = 1
+        Me.pnlNoOption.BackColor = System.Drawing.Color.Transparent
+        Me.pnlNoOption.Controls.Add(Me.lblNoOption)
+        Me.pnlNoOption.Location = New System.Drawing.Point(12, 417)
+        Me.pnlNoOption.Name = "pnlNoOption"
+        Me.pnlNoOption.Size = New System.Drawing.Size(254, 36)
+        Me.pnlNoOption.TabIndex = 1
         '
-        'Label2
+        'lblNoOption
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(20, 20)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(215, 13)
-        Me.Label2.TabIndex = 0
-        Me.Label2.Text = "You were not supposed to select that option"
+        Me.lblNoOption.AutoSize = True
+        Me.lblNoOption.Location = New System.Drawing.Point(20, 20)
+        Me.lblNoOption.Name = "lblNoOption"
+        Me.lblNoOption.Size = New System.Drawing.Size(215, 13)
+        Me.lblNoOption.TabIndex = 0
+        Me.lblNoOption.Text = "You were not supposed to select that option"
         '
         'frmAtmelWizard
         '
@@ -418,8 +418,8 @@ Partial Class frmAtmelWizard
         Me.pnlCheckSig.PerformLayout()
         Me.pnlStartPage.ResumeLayout(False)
         Me.pnlStartPage.PerformLayout()
-        Me.pnlPage1.ResumeLayout(False)
-        Me.pnlPage1.PerformLayout()
+        Me.pnlNoOption.ResumeLayout(False)
+        Me.pnlNoOption.PerformLayout()
         Me.ResumeLayout(False)
 
     End Sub
@@ -428,8 +428,8 @@ Partial Class frmAtmelWizard
     Friend WithEvents cmdPrev As System.Windows.Forms.Button
     Friend WithEvents pnlCheckSig As System.Windows.Forms.Panel
     Friend WithEvents lblSigStatus As System.Windows.Forms.Label
-    Friend WithEvents pnlPage1 As System.Windows.Forms.Panel
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents pnlNoOption As System.Windows.Forms.Panel
+    Friend WithEvents lblNoOption As System.Windows.Forms.Label
     Friend WithEvents pnlStartPage As System.Windows.Forms.Panel
     Friend WithEvents lblStartup As System.Windows.Forms.Label
     Friend WithEvents pnlTabs As libMELNENO.Controls.GradientPanel

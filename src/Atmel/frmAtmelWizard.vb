@@ -7,7 +7,7 @@ Public Class frmAtmelWizard
     ''' </summary>
     Private Enum TabPages
         StartPage       'Run through a quick Q or 2 about what they want to do?
-        Page1           'Asks the User if they want to continue?
+        NoOption        'Tells the user that the hidden option does nothing; Next stays off
         CheckSignature  'Check the signature of the micro, and state if RF or LCD micro...
         ProgramByFile   'Select files to program the micro... | maybe change some fuses...
         ProgramDevice   'Shows status of progress
@@ -20,10 +20,10 @@ Public Class frmAtmelWizard
     Private Const miTAB_HIGH As Integer = TabPages.ProgramDevice
 
     ''' <summary>
-    ''' mbTabLast is the page PrevTab returns to for pages without a fixed previous page.
+    ''' mTabLast is the page PrevTab returns to for pages without a fixed previous page.
     ''' </summary>
-    Private mbTab As TabPages = TabPages.StartPage
-    Private mbTabLast As TabPages = TabPages.StartPage
+    Private mTab As TabPages = TabPages.StartPage
+    Private mTabLast As TabPages = TabPages.StartPage
 
     Private WithEvents CAtmel As New clsAvrIspMkIIProcess
     Private CAtmelCmd As New clsAvrIspMkIICommand
@@ -95,21 +95,21 @@ Public Class frmAtmelWizard
 #Region "Tab Handlers"
 #Region "Wizard Control"
     ''' <summary>
-    ''' Both fields are reset first, so after ChangeTab mbTabLast is StartPage and not the page
+    ''' Both fields are reset first, so after ChangeTab mTabLast is StartPage and not the page
     ''' being left.
     ''' </summary>
     Private Sub StartOver()
-        mbTab = TabPages.StartPage
-        mbTabLast = TabPages.StartPage
+        mTab = TabPages.StartPage
+        mTabLast = TabPages.StartPage
         ChangeTab(TabPages.StartPage)
     End Sub
 
     ''' <summary>
     ''' ProgramByFile always goes back to StartPage and ProgramDevice goes back to ProgramByFile.
-    ''' Page1 and CheckSignature go back to the page they came from.
+    ''' NoOption and CheckSignature go back to the page they came from.
     ''' </summary>
     Private Sub PrevTab()
-        Select Case mbTab
+        Select Case mTab
             Case TabPages.ProgramByFile
                 'USER CHOSE TO CHOOSE FILES, BUT CHANGED THEIR MIND AND ISNT GONNA PROGRAM
                 ChangeTab(TabPages.StartPage)
@@ -118,17 +118,17 @@ Public Class frmAtmelWizard
                 ChangeTab(TabPages.ProgramByFile)
             Case Else
                 'DEFAULT TO LAST TAB
-                ChangeTab(mbTabLast)
+                ChangeTab(mTabLast)
         End Select
     End Sub
 
     Private Sub NextTab()
-        Select Case mbTab
+        Select Case mTab
             Case TabPages.StartPage
                 ' optStartupNone is hidden in the designer. If no option is checked, Next does
                 ' nothing.
                 If optStartupNone.Checked Then
-                    ChangeTab(TabPages.Page1)
+                    ChangeTab(TabPages.NoOption)
                 ElseIf optStartupSig.Checked Then
                     ChangeTab(TabPages.CheckSignature)
                 ElseIf optStartupProgramByFiles.Checked Then
@@ -149,9 +149,9 @@ Public Class frmAtmelWizard
     'Increments or decrements the current page by 1
     Private Sub ModifyTab(ByVal bIncrement As Boolean)
         Try
-            ' The result is mbTab - 1, or mbTab + 1 when incrementing. From ProgramByFile (3) it
+            ' The result is mTab - 1, or mTab + 1 when incrementing. From ProgramByFile (3) it
             ' gives 2 or 4. Anything outside 0 to 4 is ignored.
-            Dim iAdjust As Integer = mbTab - 1
+            Dim iAdjust As Integer = mTab - 1
             If bIncrement Then iAdjust += 2
             Select Case iAdjust
                 Case miTAB_LOW To miTAB_HIGH
@@ -167,11 +167,11 @@ Public Class frmAtmelWizard
         Try
             Select Case InTab
                 ' Values not listed here leave the current page and navigation unchanged.
-                Case TabPages.StartPage, TabPages.Page1, TabPages.CheckSignature, _
+                Case TabPages.StartPage, TabPages.NoOption, TabPages.CheckSignature, _
                         TabPages.ProgramByFile, TabPages.ProgramDevice
                     'Save current page for "PrevTab"
-                    mbTabLast = mbTab
-                    mbTab = InTab
+                    mTabLast = mTab
+                    mTab = InTab
 
                     'Set Navigation Properties
                     cmdPrev.Enabled = Not (InTab = TabPages.StartPage)
@@ -186,7 +186,7 @@ Public Class frmAtmelWizard
 
                         'ADD ANY INITIAL CODE HERE FOR WHEN THE PAGE CHANGES
                         Select Case InTab
-                            Case TabPages.Page1
+                            Case TabPages.NoOption
                                 'DISABLE NEXT SO NOT ALLOWED TO GO FORWARD
                                 cmdNext.Enabled = False
                             Case TabPages.CheckSignature
@@ -214,12 +214,12 @@ Public Class frmAtmelWizard
             ' Every child of pnlTabs whose name starts with "pnl" is treated as a page.
             ' btnpnlNavButtons starts with "btn" and stays visible. New pages must follow this
             ' naming.
-            For Each Winform As Control In pnlTabs.Controls
+            For Each ctlPage As Control In pnlTabs.Controls
                 'If its a tabpanel, hide it and let the main page determine what should go next.
                 'Check for first 3 letters
-                Select Case Mid(Winform.Name, 1, 3)
+                Select Case Mid(ctlPage.Name, 1, 3)
                     Case "pnl"
-                        Winform.Visible = False
+                        ctlPage.Visible = False
                 End Select
             Next
         Catch : End Try
@@ -230,14 +230,14 @@ Public Class frmAtmelWizard
         Try
             ' The same "pnl" prefix rule applies here. All pages stack at the origin and are
             ' anchored on all sides, so they resize with the form.
-            For Each Winform As Control In pnlTabs.Controls
+            For Each ctlPage As Control In pnlTabs.Controls
                 'Determine if it is a tab panel to work with. Otherwise, dont touch the control.
                 'Check for first 3 letters
-                Select Case Mid(Winform.Name, 1, 3)
+                Select Case Mid(ctlPage.Name, 1, 3)
                     Case "pnl"
-                        Winform.Location = New Point(0, 0)
-                        Winform.Size = New Size(497, 225)
-                        Winform.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or _
+                        ctlPage.Location = New Point(0, 0)
+                        ctlPage.Size = New Size(497, 225)
+                        ctlPage.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or _
                                          AnchorStyles.Top Or AnchorStyles.Right
                 End Select
             Next
@@ -249,8 +249,8 @@ Public Class frmAtmelWizard
         Select Case InTab
             Case TabPages.StartPage
                 pnlReturn = pnlStartPage
-            Case TabPages.Page1
-                pnlReturn = pnlPage1
+            Case TabPages.NoOption
+                pnlReturn = pnlNoOption
             Case TabPages.CheckSignature
                 pnlReturn = pnlCheckSig
             Case TabPages.ProgramByFile
@@ -342,7 +342,7 @@ Public Class frmAtmelWizard
                 ' command sent, not from the whole run.
                 For Each objKey As KnownFeedbackTypes In .Keys
                     SetStatusLabel(lblProgStatus, _
-                                   IIf(.Item(objKey), "T", "F").ToString & " : " & _
+                                   If(.Item(objKey), "T", "F") & " : " & _
                                    objKey.ToString, True)
                 Next
             End With
@@ -355,22 +355,22 @@ Public Class frmAtmelWizard
 
     Private Function InitArchiveCurrent() As Boolean
         Dim bReturn As Boolean = False
-        Dim AmPath As String = My.Application.Info.DirectoryPath & "\Archive"
-        If Not IO.Directory.Exists(AmPath) Then IO.Directory.CreateDirectory(AmPath)
+        Dim sArchivePath As String = My.Application.Info.DirectoryPath & "\Archive"
+        If Not IO.Directory.Exists(sArchivePath) Then IO.Directory.CreateDirectory(sArchivePath)
 
 
         '[ GENERALPATH ]\Archive\[ DATETIME ] RdFl.hex
         '[ GENERALPATH ]\Archive\[ DATETIME ] RdEp.eep
         '[ GENERALPATH ]\Archive\[ DATETIME ] Fuse.xml
         Dim sTime As String = MELNENO.Shares.DateString(True, " ")
-        Dim sf_flash As String = AmPath & "\" & sTime & " RdFl.hex"
-        Dim sf_eeprom As String = AmPath & "\" & sTime & " RdEp.eep"
-        Dim sfuse As String = AmPath & "\" & sTime & " Fuse.xml"
+        Dim sArchiveFlash As String = sArchivePath & "\" & sTime & " RdFl.hex"
+        Dim sArchiveEeprom As String = sArchivePath & "\" & sTime & " RdEp.eep"
+        Dim sArchiveFuse As String = sArchivePath & "\" & sTime & " Fuse.xml"
 
         ' Reads go to fixed names first. They are renamed to the timestamped archive names only
         ' after every verify step passes.
-        CAtmel.FileFlashOutput = AmPath & "\RdFl.hex"
-        CAtmel.FileEepromOutput = AmPath & "\RdEp.eep"
+        CAtmel.FileFlashOutput = sArchivePath & "\RdFl.hex"
+        CAtmel.FileEepromOutput = sArchivePath & "\RdEp.eep"
 
         'READ FLASH
         If InitReadDevice(MemoryTypes.Flash) AndAlso InitReadDevice(MemoryTypes.Eeprom) Then
@@ -378,7 +378,7 @@ Public Class frmAtmelWizard
             'VERIFY THE DEVICE (FLASH, EEPROM)
             'READ FUSES
             'VERIFY FUSES
-            Dim sStorePort As String = CAtmel.FileFlash
+            Dim sStoreFlash As String = CAtmel.FileFlash
             Dim sStoreEeprom As String = CAtmel.FileEeprom
             Try
                 ' The input files are pointed at the files just read, so the verify checks the
@@ -388,7 +388,7 @@ Public Class frmAtmelWizard
                 CAtmel.FileEeprom = CAtmel.FileEepromOutput
                 If InitVerifyDevice(MemoryTypes.Flash) _
                         AndAlso InitVerifyDevice(MemoryTypes.Eeprom) Then     'Verify Device
-                    If InitReadFuses(True, sfuse) Then 'Read Fuses
+                    If InitReadFuses(True, sArchiveFuse) Then 'Read Fuses
 
                         ' Fuse settings are saved here and restored in Finally, so the later fuse
                         ' check in InitProgramDevice compares against the configured values, not
@@ -424,7 +424,7 @@ Public Class frmAtmelWizard
             Catch ex As Exception
                 Throw
             Finally
-                CAtmel.FileFlash = sStorePort
+                CAtmel.FileFlash = sStoreFlash
                 CAtmel.FileEeprom = sStoreEeprom
             End Try
         Else
@@ -436,8 +436,8 @@ Public Class frmAtmelWizard
         If bReturn Then
             Try
                 'Verified all the files, so save the flash/eeprom data
-                System.IO.File.Move(CAtmel.FileFlashOutput, sf_flash)
-                System.IO.File.Move(CAtmel.FileEepromOutput, sf_eeprom)
+                System.IO.File.Move(CAtmel.FileFlashOutput, sArchiveFlash)
+                System.IO.File.Move(CAtmel.FileEepromOutput, sArchiveEeprom)
             Catch
             End Try
         End If
@@ -610,8 +610,7 @@ Public Class frmAtmelWizard
             If .Item(KnownFeedbackTypes.AvrIspNotFound) Then 'Device is not responding
                 lblIn.Text &= "Programming hardware not found." & vbNewLine
             ElseIf .Item(KnownFeedbackTypes.NoDeviceSpecified) Then 'Internal software issue
-                lblIn.Text &= "Internal error, command not properly formed, code " & _
-                    (2).ToString & "." & vbNewLine
+                lblIn.Text &= "Internal error, command not properly formed, code 2." & vbNewLine
             ElseIf .Item(KnownFeedbackTypes.CouldNotEnterProgramMode) Then
                 lblIn.Text &= "Could not enter programming mode." & vbNewLine & vbNewLine & _
                                 "Please check connections and try again..." & vbNewLine
@@ -634,9 +633,8 @@ Public Class frmAtmelWizard
             With dlgOpen
                 .Filter = sFilter
                 'Try to open a file selection dialog
-                Dim DialogResult As DialogResult = .ShowDialog
                 ' If the dialog is cancelled, the earlier selection is kept.
-                If DialogResult = Windows.Forms.DialogResult.OK Then
+                If .ShowDialog = Windows.Forms.DialogResult.OK Then
                     'They selected a file, so add the label
                     lblFile.Text = .FileName
                 End If

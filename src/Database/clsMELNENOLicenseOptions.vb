@@ -87,12 +87,12 @@ Namespace Database
                 ' The braces are stripped only for the parameter name. The column list keeps
                 ' Args(i) as given, so "[Name]" maps to @Name.
                 Dim sField As String = Shares.SurroundRemove(Args(i).ToString, Shares.SurroundTypes.SquareBraces)
-                Dim sString As String = "@" & sField
+                Dim sParam As String = "@" & sField
                 ' Every value is passed as its ToString text, so the server converts it to the
                 ' column type.
-                Cmd.Parameters.Add(New SqlClient.SqlParameter(sString, Args(i + 1).ToString))
+                Cmd.Parameters.Add(New SqlClient.SqlParameter(sParam, Args(i + 1).ToString))
                 sbFields.Append(Args(i).ToString & ",")
-                sbValues.Append(sString & ",")
+                sbValues.Append(sParam & ",")
             Next
             Dim sFields As String = sbFields.ToString
             Dim sValues As String = sbValues.ToString
@@ -113,12 +113,12 @@ Namespace Database
             Dim sbValues As New Text.StringBuilder
             For i As Integer = 1 To Args.GetUpperBound(0) Step 2
                 Dim sField As String = Shares.SurroundRemove(Args(i).ToString, Shares.SurroundTypes.SquareBraces)
-                Dim sString As String = "@" & sField
-                Dim prm As New SqlClient.SqlParameter(sString, Types(i))
+                Dim sParam As String = "@" & sField
+                Dim prm As New SqlClient.SqlParameter(sParam, Types(i))
                 prm.Value = Args(i + 1).ToString
                 Cmd.Parameters.Add(prm)
                 sbFields.Append(Args(i).ToString & ",")
-                sbValues.Append(sString & ",")
+                sbValues.Append(sParam & ",")
             Next
             Dim sFields As String = sbFields.ToString
             Dim sValues As String = sbValues.ToString
@@ -137,11 +137,11 @@ Namespace Database
             Dim sb As New Text.StringBuilder
             For i As Integer = 1 To Args.GetUpperBound(0) Step 2
                 Dim sField As String = Shares.SurroundRemove(Args(i).ToString, Shares.SurroundTypes.SquareBraces)
-                Dim sString As String = "@" & sField
-                Cmd.Parameters.Add(New SqlClient.SqlParameter(sString, Args(i + 1).ToString))
+                Dim sParam As String = "@" & sField
+                Cmd.Parameters.Add(New SqlClient.SqlParameter(sParam, Args(i + 1).ToString))
                 ' Builds "[Field]=@Field," for each pair. The column keeps its braces and the
                 ' parameter does not.
-                sb.Append(String.Format("{0}={1},", Args(i).ToString, sString))
+                sb.Append(String.Format("{0}={1},", Args(i).ToString, sParam))
             Next
             Dim sFields As String = sb.ToString
             sFields = Mid(sFields, 1, Len(sFields) - 1)
@@ -308,19 +308,16 @@ Namespace DX80
         ''' device adds nothing even when its points are set.
         ''' </summary>
         Public Function GetIOsUsed() As Boolean()
-            Dim b(clsDeviceMonitorSettings.iIO_MAX - 1) As Boolean
-            For i As Integer = 0 To b.GetUpperBound(0)
-                b(i) = False
-            Next
-            For Each x As clsDeviceMonitorSettings In Me
-                If x.DeviceEnabled Then
-                    Dim a() As Boolean = x.IOEnabledArray
-                    For i As Integer = 0 To a.GetUpperBound(0)
-                        If a(i) Then b(i) = True
+            Dim bUsed(clsDeviceMonitorSettings.iIO_MAX - 1) As Boolean
+            For Each CSettings As clsDeviceMonitorSettings In Me
+                If CSettings.DeviceEnabled Then
+                    Dim bEnabled() As Boolean = CSettings.IOEnabledArray
+                    For i As Integer = 0 To bEnabled.GetUpperBound(0)
+                        If bEnabled(i) Then bUsed(i) = True
                     Next
                 End If
             Next
-            Return b
+            Return bUsed
         End Function
 
         ''' <summary>
@@ -343,13 +340,10 @@ Namespace DX80
         ''' match wins, and Nothing is returned if no item matches.
         ''' </summary>
         Public Function ItemByName(ByVal sName As String) As clsDeviceMonitorSettings
-            Dim x As clsDeviceMonitorSettings = Nothing
-            For Each v As clsDeviceMonitorSettings In Me
-                If v.Name.ToLower.Trim = sName.ToLower.Trim Then
-                    x = v : Exit For
-                End If
+            For Each CSettings As clsDeviceMonitorSettings In Me
+                If CSettings.Name.ToLower.Trim = sName.ToLower.Trim Then Return CSettings
             Next
-            Return x
+            Return Nothing
         End Function
 
     End Class
@@ -433,8 +427,8 @@ Namespace DX80
         End Function
         Public Function HasIOEnabled() As Boolean
             Dim bEnabled As Boolean = False
-            For Each oIO As Boolean In bIOEnabled
-                If oIO Then bEnabled = True : Exit For
+            For Each bIO As Boolean In bIOEnabled
+                If bIO Then bEnabled = True : Exit For
             Next
             Return bEnabled
         End Function
@@ -601,8 +595,8 @@ Namespace DX80
         Private iGaugeNum As Integer
         Private sDevice As String
         Private iIO As Integer
-        Private Type1 As DeviceOutputTypes
-        Private Type2 As GaugeStyles
+        Private tStyle As DeviceOutputTypes
+        Private tGaugeStyle As GaugeStyles
 
         Property GaugeNumber() As Integer
             Get
@@ -633,19 +627,19 @@ Namespace DX80
 
         Property Style() As DeviceOutputTypes
             Get
-                Return Type1
+                Return tStyle
             End Get
             Set(ByVal value As DeviceOutputTypes)
-                Type1 = value
+                tStyle = value
             End Set
         End Property
 
         Property GaugeStyle() As GaugeStyles
             Get
-                Return Type2
+                Return tGaugeStyle
             End Get
             Set(ByVal value As GaugeStyles)
-                Type2 = value
+                tGaugeStyle = value
             End Set
         End Property
 

@@ -190,7 +190,7 @@ Namespace HttpPush
             Dim sKey, sValue As String
 
             For Each sKey In InCol.Keys
-                sValue = IIf(Len(InCol(sKey)) > 0, InCol(sKey), "").ToString
+                sValue = If(Len(InCol(sKey)) > 0, InCol(sKey), "")
                 Store(sConnectionString, iKey, sKey, sValue, InType, sPrefix)
             Next
 
